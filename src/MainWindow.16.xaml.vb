@@ -7,6 +7,9 @@ Imports System.Data.SQLite
 Partial Public Class MainWindow
     Inherits Window
 
+    Dim DecimaActual As Integer
+    Dim DecimaAnterior As Integer
+
 #Region "UI EVENTS"
 
     Private Sub ActualizarSlider()

@@ -212,12 +212,12 @@ Partial Public Class MainWindow
         seq1.addOutputChannel(ch4)
         seq1.addOutputChannel(ch41)
         'TEST TIEMPOS
-        seq1.horaInicio(0) = str2Tenths("9:00:00:0")
+        seq1.horasIni(0) = str2Tenths("9:00:00:0")
         seq1.horasFin(0) = str2Tenths("15:00:00:0")
 
         'creamos un programa
         Dim prog1 As New cProgram("Test program", "test.amp")
-        prog1.sequence(0) = seq1
+        prog1.Sequences(0) = seq1
         prog1.copySequence(0, 1)
 
     End Sub

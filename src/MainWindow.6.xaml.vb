@@ -26,16 +26,16 @@ Partial Public Class MainWindow
 		End If
 		' PointToMove must already hold at least one element; the RGBW branch replaces the
 		' whole array instead, because its hit test also returns which curve was hit.
-		If prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 0 Then
+		If prog(prog.currSequence).getChannelType(prog.currChannel) = 0 Then
 			PointToMove(0) = IsInPWMPoint(e)
 			dt_1.Start()
-		ElseIf prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 1 Then
+		ElseIf prog(prog.currSequence).getChannelType(prog.currChannel) = 1 Then
 			PointToMove(0) = IsInRGBPoint(e)
 			dt_1.Start()
-		ElseIf prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 2 Then
+		ElseIf prog(prog.currSequence).getChannelType(prog.currChannel) = 2 Then
 			PointToMove = IsInRGBWPoint(e)
 			dt_1.Start()
-		ElseIf prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 3 Then
+		ElseIf prog(prog.currSequence).getChannelType(prog.currChannel) = 3 Then
 			PointToMove(0) = IsInOUTPoint(e)
 			dt_1.Start()
 		End If
@@ -49,7 +49,7 @@ Partial Public Class MainWindow
 		Dim i As Integer
 		Dim result As Integer = -1
 		Try
-			pp = prog.sequencia(prog.currSequence).pwmChannels(prog.currSubChannel).Points
+			pp = prog(prog.currSequence).pwmChannels(prog.currSubChannel).Points
 			' The final array entry is never hit-tested; Length - 2 is the last point that can
 			' be picked.
 			For i = 0 To pp.Length - 2
@@ -73,7 +73,7 @@ Partial Public Class MainWindow
 		Dim i As Integer
 		Dim result As Integer = -1
 		Try
-			pp = prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points
+			pp = prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points
 			For i = 0 To pp.Length - 2
 				rgbv = pp(i).Value
 				If Math.Abs(pp(i).Decimas - convertXtoDecimas(e.GetPosition(canvasChannelGraph).X)) <= 20 * prog.deltaT / canvasChannelGraph.ActualWidth Then
@@ -100,7 +100,7 @@ Partial Public Class MainWindow
 		Dim result(2) As Integer
 		result(0) = -1
 		Try
-			pp = prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points
+			pp = prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points
 			For i = 0 To pp.Length - 2
 				rgbwv = pp(i).Value
 				If Math.Abs(pp(i).Decimas - convertXtoDecimas(e.GetPosition(canvasChannelGraph).X)) <= 20 * prog.deltaT / canvasChannelGraph.ActualWidth Then
@@ -124,7 +124,7 @@ Partial Public Class MainWindow
 		Dim i As Integer
 		Dim result As Integer = -1
 		Try
-			pp = prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States
+			pp = prog(prog.currSequence).outChannels(prog.currSubChannel).States
 			' On-state points sit at a quarter of the height and off-state points at three
 			' quarters: a 200 px canvas puts them at 50 and 150.
 			For i = 0 To pp.Length - 2
@@ -173,7 +173,7 @@ Partial Public Class MainWindow
 
 		If ContadorDobleClick = 2 Then
 			If prog.currChannel = -1 Then Exit Sub
-			Select Case prog.sequencia(prog.currSequence).getChannelType(prog.currChannel)
+			Select Case prog(prog.currSequence).getChannelType(prog.currChannel)
 				Case 0
 					addPWMPoint(e)
 				Case 1
@@ -198,7 +198,7 @@ Partial Public Class MainWindow
 			' added below to show absolute time.
 			Dim x As Long = convertXtoDecimas(e.GetPosition(canvasChannelGraph).X)
 			Dim levelGuide As String
-			If prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 0 Then
+			If prog(prog.currSequence).getChannelType(prog.currChannel) = 0 Then
 				Dim pwmv As Decimal = convertYtoPWM(y)
 				levelGuide = tenths2String(str2Tenths(lblSliderBegin.Content) + x)
 				levelGuide = levelGuide & "  -  " & rm.GetString("mainCanvasGraphValueLabel") & ": " & pwmv.ToString("0.0") & "%"
@@ -213,7 +213,7 @@ Partial Public Class MainWindow
 					MarkPWMPoint(e)
 				End If
 
-			ElseIf prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 1 Then
+			ElseIf prog(prog.currSequence).getChannelType(prog.currChannel) = 1 Then
 				Dim rgbv(2) As Byte
 				rgbv = convertYtoRGB(y)
 				levelGuide = tenths2String(str2Tenths(lblSliderBegin.Content) + x)
@@ -227,7 +227,7 @@ Partial Public Class MainWindow
 				Else
 					MarkRGBPoint(e)
 				End If
-			ElseIf prog.sequencia(prog.currSequence).getChannelType(prog.currChannel) = 2 Then
+			ElseIf prog(prog.currSequence).getChannelType(prog.currChannel) = 2 Then
 				Dim rgbv(2) As Byte
 				rgbv = convertYtoRGB(y)
 				Dim pwmv As Decimal = convertYtoPWM(y)
@@ -276,10 +276,10 @@ Partial Public Class MainWindow
 		Dim Anterior As Long = 0
 		If ChannelType = 0 Then
 			Try
-				If prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points.Length > 1 Then
-					For i = 0 To prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points.Length - 2
-						If prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas < Decimas Then
-							If Anterior < prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas Then Anterior = prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas
+				If prog(prog.currSequence).pwmChannels(prog.currChannel).Points.Length > 1 Then
+					For i = 0 To prog(prog.currSequence).pwmChannels(prog.currChannel).Points.Length - 2
+						If prog(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas < Decimas Then
+							If Anterior < prog(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas Then Anterior = prog(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas
 						End If
 					Next
 				End If
@@ -288,10 +288,10 @@ Partial Public Class MainWindow
 		End If
 		If ChannelType = 1 Then
 			Try
-				If prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points.Length > 1 Then
-					For i = 0 To prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points.Length - 2
-						If prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas < Decimas Then
-							If Anterior < prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas Then Anterior = prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas
+				If prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points.Length > 1 Then
+					For i = 0 To prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points.Length - 2
+						If prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas < Decimas Then
+							If Anterior < prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas Then Anterior = prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas
 						End If
 					Next
 				End If
@@ -300,10 +300,10 @@ Partial Public Class MainWindow
 		End If
 		If ChannelType = 2 Then
 			Try
-				If prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points.Length > 1 Then
-					For i = 0 To prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points.Length - 2
-						If prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas < Decimas Then
-							If Anterior < prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas Then Anterior = prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas
+				If prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points.Length > 1 Then
+					For i = 0 To prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points.Length - 2
+						If prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas < Decimas Then
+							If Anterior < prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas Then Anterior = prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas
 						End If
 					Next
 				End If
@@ -312,10 +312,10 @@ Partial Public Class MainWindow
 		End If
 		If ChannelType = 3 Then
 			Try
-				If prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States.Length > 1 Then
-					For i = 0 To prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States.Length - 2
-						If prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas < Decimas Then
-							If Anterior < prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas Then Anterior = prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas
+				If prog(prog.currSequence).outChannels(prog.currSubChannel).States.Length > 1 Then
+					For i = 0 To prog(prog.currSequence).outChannels(prog.currSubChannel).States.Length - 2
+						If prog(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas < Decimas Then
+							If Anterior < prog(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas Then Anterior = prog(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas
 						End If
 					Next
 				End If
@@ -332,30 +332,30 @@ Partial Public Class MainWindow
 		Dim i As Integer
 		Dim Seguinte As Long = sliderTime.Maximum
 		If ChannelType = 0 Then
-			For i = 0 To prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points.Length - 2
-				If prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas > Decimas Then
-					If Seguinte > prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas Then Seguinte = prog.sequencia(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas
+			For i = 0 To prog(prog.currSequence).pwmChannels(prog.currChannel).Points.Length - 2
+				If prog(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas > Decimas Then
+					If Seguinte > prog(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas Then Seguinte = prog(prog.currSequence).pwmChannels(prog.currChannel).Points(i).Decimas
 				End If
 			Next
 		End If
 		If ChannelType = 1 Then
-			For i = 0 To prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points.Length - 2
-				If prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas > Decimas Then
-					If Seguinte > prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas Then Seguinte = prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas
+			For i = 0 To prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points.Length - 2
+				If prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas > Decimas Then
+					If Seguinte > prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas Then Seguinte = prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points(i).Decimas
 				End If
 			Next
 		End If
 		If ChannelType = 2 Then
-			For i = 0 To prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points.Length - 2
-				If prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas > Decimas Then
-					If Seguinte > prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas Then Seguinte = prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas
+			For i = 0 To prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points.Length - 2
+				If prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas > Decimas Then
+					If Seguinte > prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas Then Seguinte = prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(i).Decimas
 				End If
 			Next
 		End If
 		If ChannelType = 3 Then
-			For i = 0 To prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States.Length - 2
-				If prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas > Decimas Then
-					If Seguinte > prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas Then Seguinte = prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas
+			For i = 0 To prog(prog.currSequence).outChannels(prog.currSubChannel).States.Length - 2
+				If prog(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas > Decimas Then
+					If Seguinte > prog(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas Then Seguinte = prog(prog.currSequence).outChannels(prog.currSubChannel).States(i).Decimas
 				End If
 			Next
 		End If
@@ -367,12 +367,12 @@ Partial Public Class MainWindow
 	''' the opposite end.
 	''' </summary>
 	Private Sub canvasChannelGraph_MouseRightButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles canvasChannelGraph.MouseRightButtonUp
-		Select Case prog.sequencia(prog.currSequence).getChannelType(prog.currChannel)
+		Select Case prog(prog.currSequence).getChannelType(prog.currChannel)
 			Case 0
 				Try
 					Dim pwmp() As cPWMPoint
 					Dim getPointToDelete As Integer
-					pwmp = prog.sequencia(prog.currSequence).pwmChannels(prog.currSubChannel).Points
+					pwmp = prog(prog.currSequence).pwmChannels(prog.currSubChannel).Points
 					If pwmp.Length > 2 Then
 						getPointToDelete = IsInPWMPoint(e)
 						' A miss gives -1, which matches neither end, so nothing changes.
@@ -394,7 +394,7 @@ Partial Public Class MainWindow
 				Try
 					Dim rgbp() As cRGBPoint
 					Dim rgbc(3) As Byte, getPointToDelete As Integer
-					rgbp = prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points
+					rgbp = prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points
 					If rgbp.Length > 2 Then
 						getPointToDelete = IsInRGBPoint(e)
 						If getPointToDelete = 0 Or getPointToDelete = rgbp.Length - 2 Then
@@ -425,7 +425,7 @@ Partial Public Class MainWindow
 					Dim rgbwp() As cRGBWPoint
 					Dim rgbwc(3) As Byte
 					Dim getPointToDelete() As Integer
-					rgbwp = prog.sequencia(prog.currSequence).rgbwChannels(prog.currSubChannel).Points
+					rgbwp = prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points
 					If rgbwp.Length > 2 Then
 						getPointToDelete = IsInRGBWPoint(e)
 						If getPointToDelete(0) = 0 Or getPointToDelete(0) = rgbwp.Length - 2 Then
@@ -453,7 +453,7 @@ Partial Public Class MainWindow
 				Try
 					Dim outp() As cOutputState
 					Dim getPointToDelete As Integer
-					outp = prog.sequencia(prog.currSequence).outChannels(prog.currSubChannel).States
+					outp = prog(prog.currSequence).outChannels(prog.currSubChannel).States
 					If outp.Length > 2 Then
 						getPointToDelete = IsInOUTPoint(e)
 						If getPointToDelete = 0 Or getPointToDelete = outp.Length - 2 Then
@@ -487,7 +487,7 @@ Partial Public Class MainWindow
 		Dim EllipseArray(1) As Ellipse
 		Dim p As Byte
 		Dim PX, PY As Double
-		pp = prog.sequencia(prog.currSequence).pwmChannels(prog.currSubChannel).Points
+		pp = prog(prog.currSequence).pwmChannels(prog.currSubChannel).Points
 		GetPWMPoint = IsInPWMPoint(e)
 		If Not GetPWMPoint = -1 Then PWMPointIndex = GetPWMPoint
 		If Not GetPWMPoint = -1 Then
@@ -530,7 +530,7 @@ Partial Public Class MainWindow
 		Dim EllipseArray(1) As Ellipse
 		Dim rgbp(2) As Byte
 		Dim PX, PY As Double
-		pp = prog.sequencia(prog.currSequence).rgbChannels(prog.currSubChannel).Points
+		pp = prog(prog.currSequence).rgbChannels(prog.currSubChannel).Points
 		GetRGBPoint = IsInRGBPoint(e)
 		' Same hover scheme as MarkPWMPoint, with the fill taken from the point's own RGB
 		' value.

@@ -9,7 +9,7 @@ Imports Xceed.Wpf.Toolkit.MessageBox
 Public Class dlgInputs
 
     ''' <summary>
-    ''' cmdOk_Click writes into mProg.sequence(mProg.currSequence), so SetProgram has to be called
+    ''' cmdOk_Click writes into mProg(mProg.currSequence), so SetProgram has to be called
     ''' before OK is clicked.
     ''' </summary>
     Dim mProg As cProgram
@@ -647,8 +647,8 @@ Public Class dlgInputs
         'Guardando cambios de Entrada 1
 
 
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(0).Name, mProg.sequence(mProg.currSequence).inChannels(0).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(0).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(0).Name, mProg(mProg.currSequence).inChannels(0).Actions,
+                    mProg(mProg.currSequence).inChannels(0).ActivateAtTenth,
                     txtBxInput1.Text,
                     comboREInput1.SelectedIndex,
                     comboFEInput1.SelectedIndex,
@@ -656,8 +656,8 @@ Public Class dlgInputs
                     str2Tenths(tpFEInput1.Text))
         'Guardando cambios de Entrada 2
 
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(1).Name, mProg.sequence(mProg.currSequence).inChannels(1).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(1).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(1).Name, mProg(mProg.currSequence).inChannels(1).Actions,
+                    mProg(mProg.currSequence).inChannels(1).ActivateAtTenth,
                     txtBxInput2.Text,
                     comboREInput2.SelectedIndex,
                     comboFEInput2.SelectedIndex,
@@ -665,8 +665,8 @@ Public Class dlgInputs
                     str2Tenths(tpFEInput2.Text))
 
         'Guardando cambios de Entrada 3
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(2).Name, mProg.sequence(mProg.currSequence).inChannels(2).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(2).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(2).Name, mProg(mProg.currSequence).inChannels(2).Actions,
+                    mProg(mProg.currSequence).inChannels(2).ActivateAtTenth,
                     txtBxInput3.Text,
                     comboREInput3.SelectedIndex,
                     comboFEInput3.SelectedIndex,
@@ -674,8 +674,8 @@ Public Class dlgInputs
                     str2Tenths(tpFEInput3.Text))
 
         'Guardando cambios de Entrada 4
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(3).Name, mProg.sequence(mProg.currSequence).inChannels(3).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(3).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(3).Name, mProg(mProg.currSequence).inChannels(3).Actions,
+                    mProg(mProg.currSequence).inChannels(3).ActivateAtTenth,
                     txtBxInput4.Text,
                     comboREInput4.SelectedIndex,
                     comboFEInput4.SelectedIndex,
@@ -683,8 +683,8 @@ Public Class dlgInputs
                     str2Tenths(tpFEInput4.Text))
 
         'Guardando cambios de Entrada 5
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(4).Name, mProg.sequence(mProg.currSequence).inChannels(4).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(4).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(4).Name, mProg(mProg.currSequence).inChannels(4).Actions,
+                    mProg(mProg.currSequence).inChannels(4).ActivateAtTenth,
                     txtBxInput5.Text,
                     comboREInput5.SelectedIndex,
                     comboFEInput5.SelectedIndex,
@@ -692,8 +692,8 @@ Public Class dlgInputs
                     str2Tenths(tpFEInput5.Text))
 
         'Guardando cambios de Entrada 6
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(5).Name, mProg.sequence(mProg.currSequence).inChannels(5).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(5).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(5).Name, mProg(mProg.currSequence).inChannels(5).Actions,
+                    mProg(mProg.currSequence).inChannels(5).ActivateAtTenth,
                     txtBxInput6.Text,
                     comboREInput6.SelectedIndex,
                     comboFEInput6.SelectedIndex,
@@ -701,8 +701,8 @@ Public Class dlgInputs
                     str2Tenths(tpFEInput6.Text))
 
         'Guardando cambios de Entrada 7
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(6).Name, mProg.sequence(mProg.currSequence).inChannels(6).Actions,
-                    mProg.sequence(mProg.currSequence).inChannels(6).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(6).Name, mProg(mProg.currSequence).inChannels(6).Actions,
+                    mProg(mProg.currSequence).inChannels(6).ActivateAtTenth,
                     txtBxInput7.Text,
                     comboREInput7.SelectedIndex,
                     comboFEInput7.SelectedIndex,
@@ -711,8 +711,8 @@ Public Class dlgInputs
 
         'Guardando cambios de Entrada 8
 
-        saveChannel(mProg.sequence(mProg.currSequence).inChannels(7).Name, mProg.sequence(mProg.currSequence).inChannels(7).Actions,
-            mProg.sequence(mProg.currSequence).inChannels(7).ActivateAtTenth,
+        saveChannel(mProg(mProg.currSequence).inChannels(7).Name, mProg(mProg.currSequence).inChannels(7).Actions,
+            mProg(mProg.currSequence).inChannels(7).ActivateAtTenth,
             txtBxInput8.Text,
             comboREInput8.SelectedIndex,
             comboFEInput8.SelectedIndex,

@@ -94,7 +94,6 @@ Namespace My
         ''' Provides access to WPF windows.
         ''' </summary>
         ''' <remarks></remarks>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         Friend NotInheritable Class MyWindows
             ''' <summary>
             ''' These backing fields hold this thread's default instance of each window type and
