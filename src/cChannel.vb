@@ -594,3 +594,525 @@ Public Class cRGBChannel
 
 
 End Class
+
+''' <summary>
+''' A four-colour channel. Red, green and blue are interpolated exactly as in cRGBChannel, shaped by
+''' the start point's CalRED, CalGREEN and CalBLUE percentages. White is a percentage from 0 to 100
+''' and is interpolated linearly, like a cPWMChannel value.
+''' </summary>
+Public Class cRGBWChannel
+    Private mChannel As Integer
+    Private mName As String
+    ''' <summary>
+    ''' Same spare-slot rule as the other channels: the last slot is always empty, so the point
+    ''' count is Length - 1.
+    ''' </summary>
+    Private mPoints(0) As cRGBWPoint
+    Private mGroup As Integer
+    Private mPrintEnabled As Boolean = False
+
+    Public Sub New(ByVal channel As Integer, ByVal name As String)
+        mChannel = channel
+        mName = name
+        ' Group -1 means the channel belongs to no group.
+        mGroup = -1
+    End Sub
+
+    Public Property PrintEnable() As Boolean
+        Get
+            Return mPrintEnabled
+        End Get
+
+        Set(value As Boolean)
+            mPrintEnabled = value
+        End Set
+    End Property
+
+    Public Property Name() As String
+        Get
+            If mName <> "" Then
+                Return mName
+            Else
+                ' Example: an unnamed channel 0 shows as "RGBW 1".
+                Return "RGBW " & (mChannel + 1).ToString
+            End If
+        End Get
+        Set(value As String)
+            mName = value
+        End Set
+    End Property
+
+    Public Property Group() As Integer
+        Get
+            Return mGroup
+        End Get
+        Set(ByVal value As Integer)
+            mGroup = value
+        End Set
+    End Property
+
+    Public Property Channel() As Integer
+        Get
+            Return mChannel
+        End Get
+        Set(ByVal value As Integer)
+            mChannel = value
+        End Set
+    End Property
+
+    Public Property Points() As cRGBWPoint()
+        Get
+            ' Returns a new array ordered by Decimas that holds the same point objects, with the
+            ' same empty last slot; the stored array is not reordered. Unlike the PWM and RGB
+            ' getters, each stored point is used once, so points that share a Decimas all appear,
+            ' in the order they were stored.
+            Dim fItems As New List(Of Long)
+            For i = 0 To mPoints.Length - 2
+                fItems.Add(mPoints(i).Decimas)
+            Next
+            fItems.Sort()
+            Dim puntos_ord(mPoints.Length - 1) As cRGBWPoint
+            Dim taken(mPoints.Length - 1) As Boolean
+            For i = 0 To mPoints.Length - 2
+                For k = 0 To mPoints.Length - 2
+                    If Not taken(k) And mPoints(k).Decimas = fItems(i) Then
+                        puntos_ord(i) = mPoints(k)
+                        taken(k) = True
+                        Exit For
+                    End If
+                Next
+            Next
+            Return puntos_ord
+        End Get
+        Set(ByVal value As cRGBWPoint())
+            ' The array is stored as given. It must end with the empty slot that addPoint and
+            ' every loop here rely on, e.g. New cRGBWPoint(0) {} to clear the channel.
+            mPoints = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Like cRGBChannel.addPoint, this does not check for duplicates; every point is appended.
+    ''' </summary>
+    Public Sub addPoint(ByVal pt As cRGBWPoint)
+        mPoints(mPoints.Length - 1) = pt
+        ' pt goes into the empty last slot, and growing by one restores the empty slot.
+        ReDim Preserve mPoints(mPoints.Length)
+    End Sub
+
+    Public Sub removePoint(ByVal pt As cRGBWPoint)
+        Dim idx As Integer
+        Dim remove_idx As Integer = -1
+        ' The empty last slot is not read, so a point that is not stored is simply ignored.
+        For idx = 0 To mPoints.Length - 2
+            ' Matches on time only, like cRGBChannel, and removes the first point at that time.
+            If mPoints(idx).Decimas = pt.Decimas Then
+                remove_idx = idx
+                Exit For
+            End If
+        Next
+        If remove_idx <> -1 Then
+            For i = remove_idx To mPoints.Length - 2
+                mPoints(i) = mPoints(i + 1)
+            Next
+            ' Shrinks by one, dropping the slot that the shift left behind.
+            ReDim Preserve mPoints(mPoints.Length - 2)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Returns {R, G, B, W}. All four are 0 with no points and before the first point. At or after
+    ''' the latest point its values are held. In between, R, G and B follow cRGBChannel (whole
+    ''' numbers, same calibration and rounding) and W is linear and not rounded. Example: points
+    ''' (0: 0-0-0-0, CalRED 25, CalGREEN -25, CalBLUE 0) and (200: 150-150-150-100) give
+    ''' 0-50-38-25 at tenth 50 and 100-150-112-75 at tenth 150.
+    ''' </summary>
+    Public Function getValueAtTenth(ByVal tenth As Integer) As Decimal()
+        Dim color(3) As Decimal
+
+        If mPoints.Length < 2 Then
+            Return color
+        End If
+
+        ' The latest point; of several at that time, the last stored one, which is also the one
+        ' the segment search below would start from.
+        Dim ant_pt As cRGBWPoint = mPoints(0)
+        For i = 1 To mPoints.Length - 2
+            If mPoints(i).Decimas >= ant_pt.Decimas Then
+                ant_pt = mPoints(i)
+            End If
+        Next
+
+        ' At or after the latest point, that point's values are returned (a new array).
+        If tenth >= ant_pt.Decimas Then
+            Return ant_pt.Value
+        End If
+
+        ' Here tenth lies before the latest point, so idx_d_max is always found.
+        Dim d_min As Integer = 0
+        Dim d_max As Integer = Integer.MaxValue
+        Dim idx_d_min As Integer = -1
+        Dim idx_d_max As Integer = -1
+        For i = 0 To mPoints.Length - 2
+            If mPoints(i).Decimas <= tenth And mPoints(i).Decimas >= d_min Then
+                d_min = mPoints(i).Decimas
+                idx_d_min = i
+            End If
+            If mPoints(i).Decimas > tenth And mPoints(i).Decimas < d_max Then
+                d_max = mPoints(i).Decimas
+                idx_d_max = i
+            End If
+        Next
+
+        ' Before the first point the channel is off, as in cRGBChannel.
+        If idx_d_min = -1 Then
+            Return color
+        End If
+
+        Dim vI() As Decimal = mPoints(idx_d_min).Value
+        Dim vR() As Decimal = mPoints(idx_d_max).Value
+
+        ' Calibration comes from the point that starts the segment, not the one that ends it.
+        color(0) = calibratedLevel(vI(0), vR(0), mPoints(idx_d_min).CalRED, tenth, d_min, d_max)
+        color(1) = calibratedLevel(vI(1), vR(1), mPoints(idx_d_min).CalGREEN, tenth, d_min, d_max)
+        color(2) = calibratedLevel(vI(2), vR(2), mPoints(idx_d_min).CalBLUE, tenth, d_min, d_max)
+
+        ' White ramps straight from the start value to the end value. Example: 0 to 100 over 0 to
+        ' 300 gives 33.33... at tenth 100.
+        color(3) = vI(3) + (tenth - d_min) * (vR(3) - vI(3)) / (d_max - d_min)
+
+        Return color
+    End Function
+
+    ''' <summary>
+    ''' One colour level between a start value vI at d_min and an end value vR at d_max, with the
+    ''' same two rules as cRGBChannel.getValueAtTenth. A positive percentage holds vI for that
+    ''' share of the segment, then ramps over the rest; a negative one ramps at the rate for the
+    ''' shortened span and holds vR for the last share. The result is rounded to a whole number
+    ''' half to even, as cRGBChannel's Byte assignment does.
+    ''' </summary>
+    Private Shared Function calibratedLevel(ByVal vI As Decimal, ByVal vR As Decimal, ByVal Cal As Integer,
+                                            ByVal tenth As Integer, ByVal d_min As Integer, ByVal d_max As Integer) As Decimal
+        Dim JmpLenght As Integer
+        Dim TimeLenght As Integer
+        Dim Incremento As Double
+        Dim level As Double
+
+        If Cal >= 0 Then
+            ' Example: segment 0 to 200, Cal 25, 0 to 150. The jump is 50 and the time is 150, so
+            ' the increment is 1 per tenth: tenth 50 gives 0 and tenth 110 gives 60.
+            JmpLenght = ((d_max - d_min) * Cal) / 100
+            TimeLenght = (d_max - d_min) - JmpLenght
+            ' The hold is tested first, so at 100 percent or more nothing is divided by zero.
+            If (tenth - d_min) <= JmpLenght Then
+                Return vI
+            End If
+            Incremento = vR - vI
+            Incremento = Incremento / TimeLenght
+            level = vI + ((tenth - JmpLenght - d_min) * Incremento)
+        Else
+            ' Example: Cal -25 on 0 to 200, 0 to 150. Tenth 100 gives 100, and tenth 150 onward
+            ' gives 150.
+            JmpLenght = ((d_max - d_min) * (Cal * -1)) / 100
+            TimeLenght = (d_max - d_min) - JmpLenght
+            If tenth >= (d_max - JmpLenght) Then
+                Return vR
+            End If
+            Incremento = vR - vI
+            Incremento = Incremento / TimeLenght
+            level = vI + ((tenth - d_min) * Incremento)
+        End If
+
+        Return CDec(Math.Round(level))
+    End Function
+End Class
+
+''' <summary>
+''' An on/off relay output. Its value at any tenth is the state most recently switched to.
+''' </summary>
+Public Class cOutputChannel
+    ''' <summary>
+    ''' Zero-based output number. As a DMX address it is Channel + 256.
+    ''' </summary>
+    Private mChannel As Integer
+    Private mName As String
+    ''' <summary>
+    ''' Same spare-slot rule as the points of the other channels: the last slot is always empty,
+    ''' so the state count is Length - 1.
+    ''' </summary>
+    Private mStates(0) As cOutputState
+    Private mGroup As Integer
+    Private mPrintEnabled As Boolean = False
+
+    Public Sub New(ByVal channel As Integer, ByVal name As String)
+        mChannel = channel
+        mName = name
+        ' Group -1 means the channel belongs to no group.
+        mGroup = -1
+    End Sub
+
+    Public Property PrintEnable() As Boolean
+        Get
+            Return mPrintEnabled
+        End Get
+
+        Set(value As Boolean)
+            mPrintEnabled = value
+        End Set
+    End Property
+
+    Public Property Name() As String
+        Get
+            If mName <> "" Then
+                Return mName
+            Else
+                ' Example: an unnamed channel 0 shows as "OUT 1".
+                Return "OUT " & (mChannel + 1).ToString
+            End If
+        End Get
+        Set(value As String)
+            mName = value
+        End Set
+    End Property
+
+    Public Property Group() As Integer
+        Get
+            Return mGroup
+        End Get
+        Set(ByVal value As Integer)
+            mGroup = value
+        End Set
+    End Property
+
+    Public Property Channel() As Integer
+        Get
+            Return mChannel
+        End Get
+        Set(ByVal value As Integer)
+            mChannel = value
+        End Set
+    End Property
+
+    Public Property States() As cOutputState()
+        Get
+            ' Returns a new array ordered by Decimas that holds the same state objects, with the
+            ' same empty last slot; the stored array is not reordered. States that share a Decimas
+            ' all appear, in the order they were stored.
+            Dim fItems As New List(Of Long)
+            For i = 0 To mStates.Length - 2
+                fItems.Add(mStates(i).Decimas)
+            Next
+            fItems.Sort()
+            Dim estados_ord(mStates.Length - 1) As cOutputState
+            Dim taken(mStates.Length - 1) As Boolean
+            For i = 0 To mStates.Length - 2
+                For k = 0 To mStates.Length - 2
+                    If Not taken(k) And mStates(k).Decimas = fItems(i) Then
+                        estados_ord(i) = mStates(k)
+                        taken(k) = True
+                        Exit For
+                    End If
+                Next
+            Next
+            Return estados_ord
+        End Get
+        Set(ByVal value As cOutputState())
+            ' The array is stored as given. It must end with the empty slot that addState and
+            ' every loop here rely on, e.g. New cOutputState(0) {} to clear the channel.
+            mStates = value
+        End Set
+    End Property
+
+    Public Sub addState(ByVal st As cOutputState)
+        For iIndex = 0 To mStates.Length - 2
+            ' As in cPWMChannel.addPoint, a state is skipped only when both time and state match
+            ' an existing one.
+            If mStates(iIndex).Decimas = st.Decimas And mStates(iIndex).State = st.State Then
+                Exit Sub
+            End If
+        Next
+        mStates(mStates.Length - 1) = st
+        ' st goes into the empty last slot, and growing by one restores the empty slot.
+        ReDim Preserve mStates(mStates.Length)
+    End Sub
+
+    Public Sub removeState(ByVal st As cOutputState)
+        Dim idx As Integer
+        Dim remove_idx As Integer = -1
+        ' The empty last slot is not read, so a state that is not stored is simply ignored.
+        For idx = 0 To mStates.Length - 2
+            ' Matches on time and state, and removes only the first match.
+            If mStates(idx).Decimas = st.Decimas And mStates(idx).State = st.State Then
+                remove_idx = idx
+                Exit For
+            End If
+        Next
+        If remove_idx <> -1 Then
+            For i = remove_idx To mStates.Length - 2
+                mStates(i) = mStates(i + 1)
+            Next
+            ' Shrinks by one, dropping the slot that the shift left behind.
+            ReDim Preserve mStates(mStates.Length - 2)
+        End If
+    End Sub
+
+    Public Sub updateState(ByVal st_index As Integer, ByVal new_value As cOutputState)
+        ' st_index is a position in the stored, unsorted array, not in the order returned by
+        ' States.
+        mStates(st_index) = new_value
+    End Sub
+
+    ''' <summary>
+    ''' The State of the latest state at or before tenth; when several share that time, the one
+    ''' that comes last in States. False with no states and before the first state.
+    ''' </summary>
+    Public Function getValueAtTenth(ByVal tenth As Integer) As Boolean
+        Dim value As Boolean = False
+        Dim d_min As Integer = Integer.MinValue
+        For i = 0 To mStates.Length - 2
+            If mStates(i).Decimas <= tenth And mStates(i).Decimas >= d_min Then
+                d_min = mStates(i).Decimas
+                value = mStates(i).State
+            End If
+        Next
+        Return value
+    End Function
+
+    ''' <summary>
+    ''' The tenths, in order, where the output changes. The output starts off, so a first state
+    ''' that is off is not an edge. The array holds exactly the edges, with no empty slot. Example:
+    ''' states 10 off, 100 on, 200 on, 300 off give {100, 300}.
+    ''' </summary>
+    Public Function getEdges() As Long()
+        Dim sorted() As cOutputState = States
+        Dim edges As New List(Of Long)
+        Dim previous As Boolean = False
+        For i = 0 To sorted.Length - 2
+            If sorted(i).State <> previous Then
+                edges.Add(sorted(i).Decimas)
+                previous = sorted(i).State
+            End If
+        Next
+        Return edges.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Returns {start, end} of the stretch with one output value that holds tenth: start is the
+    ''' latest edge at or before tenth (0 if none), end the first edge after it (-1 if the value
+    ''' holds to the end). With the getEdges example, tenth 150 gives {100, 300}, tenth 50 gives
+    ''' {0, 100} and tenth 400 gives {300, -1}.
+    ''' </summary>
+    Public Function getStFlanks(ByVal tenth As Long) As Long()
+        Dim flanks(1) As Long
+        flanks(0) = 0
+        flanks(1) = -1
+        For Each edge As Long In getEdges()
+            If edge <= tenth Then
+                flanks(0) = edge
+            Else
+                flanks(1) = edge
+                Exit For
+            End If
+        Next
+        Return flanks
+    End Function
+
+    Public Function str() As String
+        str = "OUT channel " & CStr(mChannel) & ", " & Name & Environment.NewLine
+
+        If mStates.Length < 2 Then
+            Exit Function
+        End If
+        ' Lists the states in time order, one indented line each.
+        Dim sorted() As cOutputState = States
+        For i = 0 To sorted.Length - 2
+            str &= sorted(i).str & Environment.NewLine
+        Next
+    End Function
+End Class
+
+''' <summary>
+''' One timed on/off state of a cOutputChannel.
+''' </summary>
+Public Class cOutputState
+    ''' <summary>
+    ''' Time in tenths of a second, so 15 means 1.5 s.
+    ''' </summary>
+    Private mDecimas As Integer
+    Private mState As Boolean
+    Private mNotes As String
+
+    Public Sub New(ByVal decimas As Integer, ByVal state As Boolean, ByVal notes As String)
+        mDecimas = decimas
+        mState = state
+        mNotes = notes
+    End Sub
+
+    Public Property Notes() As String
+        Get
+            Return mNotes
+        End Get
+        Set(ByVal value As String)
+            mNotes = value
+        End Set
+    End Property
+
+    Public Property Decimas() As Integer
+        Get
+            Return mDecimas
+        End Get
+        Set(ByVal value As Integer)
+            mDecimas = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The same time as Decimas, under the name cVirtualChannel reads.
+    ''' </summary>
+    Public ReadOnly Property ETime() As Integer
+        Get
+            Return mDecimas
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True means on.
+    ''' </summary>
+    Public Property State() As Boolean
+        Get
+            Return mState
+        End Get
+        Set(ByVal value As Boolean)
+            mState = value
+        End Set
+    End Property
+
+    Public Property Time() As String
+        Get
+            Return tenths2String(mDecimas)
+        End Get
+        Set(ByVal value As String)
+            mDecimas = CInt(str2Tenths(value))
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Notes set to Nothing print as empty parentheses.
+    ''' </summary>
+    Public Function str() As String
+        Dim temp As String = "  OUT state, " & mDecimas.ToString & "(" & tenths2String(mDecimas) & "),"
+        If mState Then
+            temp = temp & "ON"
+        Else
+            temp = temp & "OFF"
+        End If
+        temp = temp & " (" & mNotes & ")"
+        Return temp
+    End Function
+End Class
+
+''' <summary>
+''' Base class of cVirtualChannel. It adds no members of its own.
+''' </summary>
+Public Class cBaseChannel
+End Class
