@@ -14,50 +14,6 @@ Imports System.Windows.Forms
 #End Region ' Imports
 
 Partial Public Class MainWindow
-    Friend WithEvents mainWindow As MainWindow
-    Friend WithEvents menuRow As System.Windows.Controls.RowDefinition
-    Friend WithEvents topRow As System.Windows.Controls.RowDefinition
-    Friend WithEvents controlRow As System.Windows.Controls.RowDefinition
-    Friend WithEvents bottomRow As System.Windows.Controls.RowDefinition
-    Friend WithEvents mainMenu As System.Windows.Controls.Menu
-    Friend WithEvents Archivo As System.Windows.Controls.MenuItem
-    Friend WithEvents Guardar_como As System.Windows.Controls.MenuItem
-    Friend WithEvents Edición As System.Windows.Controls.MenuItem
-    Friend WithEvents btnDeshacer As System.Windows.Controls.MenuItem
-    Friend WithEvents btnRehacer As System.Windows.Controls.MenuItem
-    Friend WithEvents menuEditClearChannel As System.Windows.Controls.MenuItem
-    Friend WithEvents menuEditDelaySequece As System.Windows.Controls.MenuItem
-    Friend WithEvents Ver As System.Windows.Controls.MenuItem
-    Friend WithEvents ZoomIn As System.Windows.Controls.MenuItem
-    Friend WithEvents ZoomOut As System.Windows.Controls.MenuItem
-    Friend WithEvents Conexiones As System.Windows.Controls.MenuItem
-    Friend WithEvents Conectar As System.Windows.Controls.MenuItem
-    Friend WithEvents ConfigurarRedWIFI As System.Windows.Controls.MenuItem
-    Friend WithEvents ConexectarWifi As System.Windows.Controls.MenuItem
-    Friend WithEvents Desconectar As System.Windows.Controls.MenuItem
-    Friend WithEvents Ayuda As System.Windows.Controls.MenuItem
-    Friend WithEvents Version As System.Windows.Controls.MenuItem
-    Friend WithEvents VersionNumber As System.Windows.Controls.MenuItem
-    Friend WithEvents ConctarAequipo As System.Windows.Controls.MenuItem
-    Friend WithEvents EstadoConexion As System.Windows.Controls.MenuItem
-    Friend WithEvents Actualizar As System.Windows.Controls.MenuItem
-    Friend WithEvents ScrolChannelList As System.Windows.Controls.ScrollViewer
-    Friend WithEvents canvasChannelList As System.Windows.Controls.Canvas
-    Friend WithEvents GirdMain As System.Windows.Controls.Grid
-    Friend WithEvents StackPanel2 As System.Windows.Controls.StackPanel
-    Friend WithEvents mediaFrame As System.Windows.Controls.MediaElement
-    Friend WithEvents canvasAudio As System.Windows.Controls.Canvas
-    Friend WithEvents txtBegin1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtEnd1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBegin2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtEnd2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBegin3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtEnd3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBegin4 As System.Windows.Controls.TextBox
-    Friend WithEvents txtEnd4 As System.Windows.Controls.TextBox
-    Friend WithEvents cmdMonday As System.Windows.Controls.Button
-    Friend WithEvents cmdTuesday As System.Windows.Controls.Button
-    Friend WithEvents cmdWednesday As System.Windows.Controls.Button
 
 #Region "Channel List"
     ''' <summary>
