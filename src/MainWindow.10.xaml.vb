@@ -334,11 +334,11 @@ Partial Public Class MainWindow
 
     Public Sub Timer100ms(ByVal obj As Object)
         Do
-            ' Invoke blocks until the UI thread has run the empty action. The body runs at least
+            ' Invoke blocks until the UI thread has moved the slider. The body runs at least
             ' once, even when playback is already stopped. The loop ends once playback stops or
             ' the program is exiting.
-            Me.Dispatcher.Invoke(New Action(Sub()
-                                            End Sub))
+            Me.Dispatcher.Invoke(New Action(AddressOf ActualizarSlider))
+            System.Threading.Thread.Sleep(10)
         Loop While (Reproduciendo = True And ExitProgram = False)
 
 

@@ -671,13 +671,16 @@ Partial Public Class MainWindow
 
                 CopyOfprog(Index).resetSequence(0)
                 CopyOfprog(Index + 1).CloneSeqToNewSeq(CopyOfprog(Index).sequences(0), False)
+                UndoSeq(Index) = UndoSeq(Index + 1)
             Next
 
             CopyOfprog(MAX_UNDO).resetSequence(0)
             prog.CloneSeqToNewSeq(CopyOfprog(MAX_UNDO).sequences(0), False)
+            UndoSeq(MAX_UNDO) = prog.currSequence
         Else
             CopyOfprog(CurrentUndo + 1).resetSequence(0)
             prog.CloneSeqToNewSeq(CopyOfprog(CurrentUndo + 1).sequences(0), False)
+            UndoSeq(CurrentUndo + 1) = prog.currSequence
 
             CurrentUndo += 1
             btnDeshacer.IsEnabled = True
@@ -689,7 +692,7 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Restores the snapshot one step back into sequence 0 of prog. The selected channel is kept
+    ''' Restores the snapshot one step back into the day it was taken from. The selected channel is kept
     ''' across the restore, so the same track stays selected afterwards.
     ''' </summary>
     Private Sub menuEditUndo(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
@@ -708,6 +711,8 @@ Partial Public Class MainWindow
             End If
 
             If CurrentUndo > 0 Then
+                ' The snapshot goes back into the day it was taken from, which becomes the current day.
+                prog.currSequence = UndoSeq(CurrentUndo - 1)
 
                 ' SecuenceHaveMedia 1 means video and 2 means audio. When both sides have media,
                 ' the current track is first copied into the snapshot, so undoing an edit keeps
@@ -728,8 +733,8 @@ Partial Public Class MainWindow
                     Catch
                     End Try
 
-                    prog.resetSequence(0)
-                    CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog.sequences(0), True)
+                    prog.resetSequence(prog.currSequence)
+                    CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog.sequences(prog.currSequence), True)
 
                     CurrentUndo -= 1
                     btnRehacer.IsEnabled = True
@@ -738,16 +743,16 @@ Partial Public Class MainWindow
                     ' The snapshot has no media here, so it is restored as it was saved.
                     If prog.sequences(prog.currSequence).SecuenceHaveMedia > 0 And CopyOfprog(CurrentUndo - 1).sequences(0).SecuenceHaveMedia = 0 Then
 
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog.sequences(0), True)
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog.sequences(prog.currSequence), True)
 
                         CurrentUndo -= 1
                         btnRehacer.IsEnabled = True
                     Else
                         ' The current sequence has no media here. After the restore, the last
                         ' video or audio is added again if the restored sequence reports one.
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog.sequences(0), False)
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog.sequences(prog.currSequence), False)
 
                         If prog.sequences(prog.currSequence).SecuenceHaveMedia = 1 Then
                             prog.sequences(prog.currSequence).addVideo(LastVideo)

@@ -37,8 +37,8 @@ Partial Public Class MainWindow
                 DecimaAnterior = DecimaActual
             End If
         Else
-            ' At the end, the play-button handler runs as if clicked, stopping playback.
-            cmdMediaPlay_Click(cmdMediaPlay, New RoutedEventArgs)
+            ' At the end, the pause-button handler runs as if clicked, stopping playback.
+            cmdMediaPause_Click(cmdMediaPause, New RoutedEventArgs)
         End If
 
     End Sub

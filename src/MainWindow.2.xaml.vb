@@ -19,6 +19,7 @@ Partial Public Class MainWindow
         ' The upper bound is MAX_UNDO + 1, but the loop below creates programs only for indices 0
         ' through MAX_UNDO.
         CopyOfprog = New cProgram(MAX_UNDO + 1) {}
+        UndoSeq = New Integer(MAX_UNDO + 1) {}
         Comunication = New TcpComunications()
         ContadorDobleClick = 0
         ' Upper bound 2 gives three entries.

@@ -268,15 +268,15 @@ Partial Public Class MainWindow
                 tipoCanal = prog(prog.currSequence).getChannelType(prog.currChannel)
                 ' 0: canales PWM  1: canales RGB   2: canales RGBW   3: canales salida  4: canales de entrada -1: errores
                 If tipoCanal = 0 Then ' Canales PWM
-                    prog(prog.currSequence).removePWMChannel(prog.currChannel)
+                    prog(prog.currSequence).removePWMChannel(prog.currSubChannel)
                 ElseIf tipoCanal = 1 Then 'Canales RGB
-                    prog(prog.currSequence).removeRGBChannel(prog.currChannel)
+                    prog(prog.currSequence).removeRGBChannel(prog.currSubChannel)
                 ElseIf tipoCanal = 2 Then ' Canales RGBW
-                    prog(prog.currSequence).removeRGBWChannel(prog.currChannel)
+                    prog(prog.currSequence).removeRGBWChannel(prog.currSubChannel)
                 ElseIf tipoCanal = 3 Then 'Canales de salida
-                    prog(prog.currSequence).removeOutputChannel(prog.currChannel)
+                    prog(prog.currSequence).removeOutputChannel(prog.currSubChannel)
                 ElseIf tipoCanal = 4 Then ' Canales de entrada
-                    prog(prog.currSequence).removeInputChannel(prog.currChannel)
+                    prog(prog.currSequence).removeInputChannel(prog.currSubChannel)
                 End If
                 ' The selection moves to the previous channel, so deleting channel 0 leaves -1,
                 ' the media track, selected.

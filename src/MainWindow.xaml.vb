@@ -43,6 +43,7 @@ Partial Public Class MainWindow
     ''' written.
     ''' </summary>
     Dim CopyOfprog() As cProgram
+    Dim UndoSeq() As Integer ' The day each undo snapshot was taken from
     Dim Comunication As TcpComunications
 
     ''' <summary>

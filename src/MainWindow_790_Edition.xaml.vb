@@ -17,6 +17,7 @@ Partial Public Class MainWindow
         If SavedUndoCount > 0 Then
             IsUndoRedo = True   'Controla si es una acción del proceso de deshacer o rehacer     
             If CurrentUndo < (SavedUndoCount - 1) Then
+                prog.currSequence = UndoSeq(CurrentUndo + 1)
                 ' This is the same logic as redoCmd, so a change to one has to be made in the
                 ' other.
                 If ((prog(prog.currSequence).SecuenceHaveMedia > 0) And (CopyOfprog(CurrentUndo + 1)(0).SecuenceHaveMedia > 0)) Then
@@ -31,17 +32,17 @@ Partial Public Class MainWindow
                         CopyOfprog(CurrentUndo + 1)(0).addAudio(tmpAudio)
                     End If
 
-                    prog.resetSequence(0)
-                    CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(0), True)   'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
+                    prog.resetSequence(prog.currSequence)
+                    CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(prog.currSequence), True)   'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
                     CurrentUndo += 1
                 Else
                     If ((prog(prog.currSequence).SecuenceHaveMedia = 0) And (CopyOfprog(CurrentUndo + 1)(0).SecuenceHaveMedia > 0)) Then     'Si tiene un video o audio cargado en la experiencia
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(0), True)   'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(prog.currSequence), True)   'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
                         CurrentUndo += 1
                     Else
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(0), False)   'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(prog.currSequence), False)   'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
                         CurrentUndo += 1
                     End If
                 End If
@@ -155,6 +156,7 @@ Partial Public Class MainWindow
             ' Step 0 is the oldest snapshot. At 0 nothing is restored, Undo is disabled and Redo
             ' is enabled.
             If CurrentUndo > 0 Then
+                prog.currSequence = UndoSeq(CurrentUndo - 1)
                 'Si en ambos casos tienen el mismo audio no se hace nada pero en el caso de que el próximo paso
                 If ((prog(prog.currSequence).SecuenceHaveMedia > 0) And (CopyOfprog(CurrentUndo - 1)(0).SecuenceHaveMedia > 0)) Then
                     ' Any exception while copying the media is swallowed, so the restore below
@@ -173,24 +175,24 @@ Partial Public Class MainWindow
 
                     End Try
 
-                    prog.resetSequence(0)
+                    prog.resetSequence(prog.currSequence)
                     ' In undo, True is passed whenever the current sequence has media, so its
                     ' media is not reloaded from the snapshot.
-                    CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog(0), True)    'Pasa la copya a la actual
+                    CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog(prog.currSequence), True)    'Pasa la copya a la actual
                     CurrentUndo -= 1    'Disminuye un paso hacia atrás el deshacer 
                     btnRehacer.IsEnabled = True
                 Else
                     If ((prog(prog.currSequence).SecuenceHaveMedia > 0) And (CopyOfprog(CurrentUndo - 1)(0).SecuenceHaveMedia = 0)) Then
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog(0), True)    'Pasa la copya a la actual
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog(prog.currSequence), True)    'Pasa la copya a la actual
                         CurrentUndo -= 1    'Disminuye un paso hacia atrás el deshacer 
                         btnRehacer.IsEnabled = True
                     Else
-                        prog.resetSequence(0)
+                        prog.resetSequence(prog.currSequence)
                         ' The current sequence had no media, so it is restored with False.
                         ' LastVideo or LastAudio is then attached again if the restored sequence
                         ' has media.
-                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog(0), False)  'Pasa la copya a la actual
+                        CopyOfprog(CurrentUndo - 1).CloneSeqToNewSeq(prog(prog.currSequence), False)  'Pasa la copya a la actual
                         If prog(prog.currSequence).SecuenceHaveMedia = 1 Then     'Video
                             prog(prog.currSequence).addVideo(LastVideo)
                         Else
@@ -222,6 +224,7 @@ Partial Public Class MainWindow
             ' Redo is possible only while a later snapshot exists, that is, while CurrentUndo is
             ' below SavedUndoCount - 1.
             If CurrentUndo < (SavedUndoCount - 1) Then
+                prog.currSequence = UndoSeq(CurrentUndo + 1)
                 ' When both the current sequence and the next snapshot have media, the current
                 ' media is added to the snapshot before restoring, so the restored sequence keeps
                 ' it. SecuenceHaveMedia 1 means video; any other non-zero value is taken as audio
@@ -238,19 +241,19 @@ Partial Public Class MainWindow
                         CopyOfprog(CurrentUndo + 1)(0).addAudio(tmpAudio)
                     End If
 
-                    prog.resetSequence(0)
+                    prog.resetSequence(prog.currSequence)
                     ' True is passed whenever the snapshot being restored has media, and False
                     ' when it has none.
-                    CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(0), True)    'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
+                    CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(prog.currSequence), True)    'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
                     CurrentUndo += 1
                 Else
                     If ((prog(prog.currSequence).SecuenceHaveMedia = 0) And (CopyOfprog(CurrentUndo + 1)(0).SecuenceHaveMedia > 0)) Then
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(0), True)    'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(prog.currSequence), True)    'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
                         CurrentUndo += 1
                     Else
-                        prog.resetSequence(0)
-                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(0), False)    'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
+                        prog.resetSequence(prog.currSequence)
+                        CopyOfprog(CurrentUndo + 1).CloneSeqToNewSeq(prog(prog.currSequence), False)    'Esto debe rehacer el objeto prog con el anterior, aunque no debe de cargar el último video ya que el que se va a guardar es el mismo
                         CurrentUndo += 1
                     End If
                 End If
