@@ -285,6 +285,7 @@ Partial Public Class MainWindow
 
                 ' The default address is stored so that it is used next time.
                 My.Settings.lastIp = "192.168.2.1"
+                IPAddres = My.Settings.lastIp
                 Comunication.Connect(14400, IPAddres)
 
             End If

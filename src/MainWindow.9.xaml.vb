@@ -296,9 +296,8 @@ Partial Public Class MainWindow
             frmAddOut.Notes = tmpOutState(indexOfPoint).Notes
         End If
         If Comunication.ConnectionState And Not Reproduciendo Then
-            ' CInt of a Boolean gives -1 for True and 0 for False. channelIndex is the last index
-            ' that matched in time, or 0 if none did.
-            Comunication.SendAllCurrentColors(prog, pointPosition, channelIndex, CInt(onState))
+            ' The output being edited is previewed with the state the dialog opens with: ON is 255.
+            Comunication.SendAllCurrentColors(prog, pointPosition, frmAddOut.outChannel.Channel, If(frmAddOut.State, 255, 0))
         End If
 
 
