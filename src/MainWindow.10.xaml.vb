@@ -215,6 +215,7 @@ Partial Public Class MainWindow
         ' Sequences 0 to 6 are the seven days. Both views are redrawn on every pass.
         For i = 0 To 6
             prog.resetSequence(i)
+            prog(i).Groups = New String(0) {}
             refreshChannel()
             refreshChannelList()
         Next i

@@ -21,9 +21,6 @@ Partial Public Class MainWindow
         dlg.InitialDirectory = My.Settings.lastPathOpened
         dlg.Filter = "PELTARO files|*.db"
         dlg.RestoreDirectory = True
-        ' This runs before the dialog opens, so sequence 0's groups are cleared even when the user
-        ' cancels.
-        Array.Clear(prog(0).Groups, 0, prog(0).Groups.Length)
 
         Dim result = dlg.ShowDialog()
         Dim idSeq As Integer
@@ -226,9 +223,10 @@ Partial Public Class MainWindow
                 Dim mediaType As String = New String(CType(reader("TipoMedia"), Char()))
                 ' Only the file name of the stored path is kept, and it is joined to the folder of
                 ' the opened .db. With D:\show\p.db and File "C:\x\song.mp3" the result is
-                ' D:\show\song.mp3, so media must sit beside the database, where the export puts
-                ' it.
+                ' D:\show\song.mp3, where save and export put it; media not found there keeps the
+                ' stored path.
                 Dim mediaFile As String = System.IO.Path.GetDirectoryName(path) & "\" & System.IO.Path.GetFileName(CStr(reader("File")))
+                If Not System.IO.File.Exists(mediaFile) Then mediaFile = CStr(reader("File"))
                 If mediaType.Equals("Video") Then
                     ' Video StartTime goes through CInt, so it overflows above Int32.MaxValue.
                     ' Audio below uses CLng.

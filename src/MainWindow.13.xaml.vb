@@ -72,9 +72,9 @@ Partial Public Class MainWindow
 
                 End If
 
-                ' Runs before temp.db is copied, so the saved file is temp.db as it stands after
-                ' this call.
-                GuardarConfig()
+                ' Runs before temp.db is copied; when the check is cancelled (True) nothing is
+                ' written.
+                If GuardarConfig() Then Exit Sub
 
                 ' UICancelOption.DoNothing means a cancel in the copy dialog does not throw.
                 My.Computer.FileSystem.CopyFile("C:\PELTARO\temp\temp.db", NuevoPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
@@ -124,7 +124,7 @@ Partial Public Class MainWindow
 
             End If
 
-            GuardarConfig()
+            If GuardarConfig() Then Exit Sub
 
             My.Computer.FileSystem.CopyFile("C:\PELTARO\temp\temp.db", LastSavedFileName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
             ProgramChanged = False
