@@ -74,17 +74,17 @@ Partial Public Class TcpComunications
                 ' Every array here is walked to Length - 2, so its last element is never saved. An
                 ' array of length 0 or 1 writes no rows, which also keeps the 17 / (Length - 1)
                 ' step below from being evaluated with a zero divisor.
-                For j = 0 To prog.programs(i).pwmChannels.Length() - 2
+                For j = 0 To prog(i).pwmChannels.Length() - 2
                     ' Each of the seven categories moves the bar 17 units, split evenly across its
                     ' items. With five channels the steps land at +0, +4.25, +8.5 and +12.75
                     ' before the category total adds the full 17.
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).pwmChannels.Length() - 1)) * j
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).pwmChannels.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     ' Invoke runs the dialog's update method before the loop continues, because
                     ' the inserts run on the calling thread.
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.Update))
 
-                    Dim name As String = prog.programs(i).pwmChannels(j).Name
+                    Dim name As String = prog(i).pwmChannels(j).Name
                     ' The count is never reset and is shared by the PWM, OUT, RGB and RGBW
                     ' channels of all sequences. This keeps each idChannel unique across those
                     ' tables, and the point rows are linked to their channel only through it.
@@ -92,16 +92,16 @@ Partial Public Class TcpComunications
                     Dim idSeq As String = i.ToString()
                     Dim type As String
                     Dim chan As String
-                    If (prog.programs(i).pwmChannels(j).IsDMX) Then
+                    If (prog(i).pwmChannels(j).IsDMX) Then
                         type = "DMX"
                         ' DMX channels are stored 256 lower than their in-memory number, so
                         ' channel 300 is written as 44. HDLR channels keep their number.
-                        chan = CType((prog.programs(i).pwmChannels(j).Channel - 256), String).ToString
+                        chan = CType((prog(i).pwmChannels(j).Channel - 256), String).ToString
                     Else
                         type = "HDLR"
-                        chan = prog.programs(i).pwmChannels(j).Channel.ToString()
+                        chan = prog(i).pwmChannels(j).Channel.ToString()
                     End If
-                    Dim isGroup As String = prog.programs(i).pwmChannels(j).Group.ToString
+                    Dim isGroup As String = prog(i).pwmChannels(j).Group.ToString
 
                     cmd.CommandText = "INSERT INTO PWMChannels (idChannel, idSeq, Name, ChannelAddr,Type, IsGroup) 
                  VALUES (" & id & "," & idSeq & ",@name," & chan & ",'" & type & "'," & isGroup & ")"
@@ -117,12 +117,12 @@ Partial Public Class TcpComunications
                     Dim value As String
 
                     Dim k As Integer
-                    For k = 0 To prog.programs(i).pwmChannels(j).Points.Length() - 2
+                    For k = 0 To prog(i).pwmChannels(j).Points.Length() - 2
 
 
-                        decima = prog.programs(i).pwmChannels(j).Points(k).Decimas.ToString()
-                        notas = prog.programs(i).pwmChannels(j).Points(k).Notes
-                        value = prog.programs(i).pwmChannels(j).Points(k).Value.ToString()
+                        decima = prog(i).pwmChannels(j).Points(k).Decimas.ToString()
+                        notas = prog(i).pwmChannels(j).Points(k).Notes
+                        value = prog(i).pwmChannels(j).Points(k).Value.ToString()
 
                         cmdPointer.CommandText = "INSERT INTO PWMPoints(idChannel, Decima, Value, Notas) 
                      VALUES (" & id & "," & decima & ",'" & value & "',@notas)"
@@ -146,16 +146,16 @@ Partial Public Class TcpComunications
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateProgressBar))
 
 
-                For j = 0 To prog.programs(i).outChannels.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).outChannels.Length() - 1)) * j
+                For j = 0 To prog(i).outChannels.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).outChannels.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.Update))
 
-                    Dim name As String = prog.programs(i).outChannels(j).Name
+                    Dim name As String = prog(i).outChannels(j).Name
                     Dim id As String = count.ToString()
                     Dim idSeq As String = i.ToString()
-                    Dim chan As String = prog.programs(i).outChannels(j).Channel.ToString()
-                    Dim group As String = prog.programs(i).outChannels(j).Group.ToString()
+                    Dim chan As String = prog(i).outChannels(j).Channel.ToString()
+                    Dim group As String = prog(i).outChannels(j).Group.ToString()
                     cmd.CommandText = "INSERT INTO OUTChannels (idChannel, idSeq, Name, ChannelAddr,IsGroup) 
                  VALUES (" & id & "," & idSeq & ",@name," & chan & ",'" & group & "')"
                     cmd.Parameters.Clear()
@@ -169,12 +169,12 @@ Partial Public Class TcpComunications
                     Dim notas As String
 
                     Dim k As Integer
-                    For k = 0 To prog.programs(i).outChannels(j).States.Length() - 2
+                    For k = 0 To prog(i).outChannels(j).States.Length() - 2
 
 
-                        decima = prog.programs(i).outChannels(j).States(k).Decimas.ToString()
-                        state = prog.programs(i).outChannels(j).States(k).State
-                        notas = prog.programs(i).outChannels(j).States(k).Notes
+                        decima = prog(i).outChannels(j).States(k).Decimas.ToString()
+                        state = prog(i).outChannels(j).States(k).State
+                        notas = prog(i).outChannels(j).States(k).Notes
 
                         cmdPointer.CommandText = "INSERT INTO OUTPoints(idChannel, Decima, State, Notas) 
                      VALUES (" & id & "," & decima & ",'" & state & "',@notas)"
@@ -192,17 +192,17 @@ Partial Public Class TcpComunications
                 statusBar.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateProgressBar))
 
-                For j = 0 To prog.programs(i).inChannels.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).inChannels.Length() - 1)) * j
+                For j = 0 To prog(i).inChannels.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).inChannels.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Background, New Action(AddressOf statusBar.update))
 
-                    Dim name As String = prog.programs(i).inChannels(j).Name
-                    Dim chan As String = prog.programs(i).inChannels(j).Channel.ToString()
+                    Dim name As String = prog(i).inChannels(j).Name
+                    Dim chan As String = prog(i).inChannels(j).Channel.ToString()
                     ' Actions(0) and Actions(1) are both read, so every input channel needs at
                     ' least two actions.
-                    Dim action As String = prog.programs(i).inChannels(j).Actions(0).ToString()
-                    Dim action1 As String = prog.programs(i).inChannels(j).Actions(1).ToString()
+                    Dim action As String = prog(i).inChannels(j).Actions(0).ToString()
+                    Dim action1 As String = prog(i).inChannels(j).Actions(1).ToString()
 
                     Dim startAt As String = ""
                     ' Only the first match in this chain is rewritten. A 4 becomes 5 and takes the
@@ -211,10 +211,10 @@ Partial Public Class TcpComunications
                     ' is saved as (5,4).
                     If action.Equals("4") Then
                         action = "5"
-                        startAt = prog.programs(i).inChannels(j).ActivateAtTenth(0).ToString()
+                        startAt = prog(i).inChannels(j).ActivateAtTenth(0).ToString()
                     ElseIf action1.Equals("4") Then
                         action1 = "5"
-                        startAt = prog.programs(i).inChannels(j).ActivateAtTenth(1).ToString()
+                        startAt = prog(i).inChannels(j).ActivateAtTenth(1).ToString()
                     ElseIf action.Equals("5") Then
                         action = "6"
                     ElseIf action1.Equals("5") Then
@@ -236,12 +236,12 @@ Partial Public Class TcpComunications
                 statusBar.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateProgressBar))
 
-                For j = 0 To prog.programs(i).Groups.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).Groups.Length() - 1)) * j
+                For j = 0 To prog(i).Groups.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).Groups.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Background, New Action(AddressOf statusBar.updateGroups))
 
-                    Dim name As String = prog.programs(i).Groups(j)
+                    Dim name As String = prog(i).Groups(j)
                     ' The group id is the array index, which restarts at 0 in every sequence, so
                     ' only the pair (idSeq, idGroup) identifies a group.
                     Dim idGroup As String = j.ToString()
@@ -260,18 +260,18 @@ Partial Public Class TcpComunications
                 statusBar.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateProgressBar))
 
-                For j = 0 To prog.programs(i).rgbChannels.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).rgbChannels.Length() - 1)) * j
+                For j = 0 To prog(i).rgbChannels.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).rgbChannels.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateRGB))
 
-                    Dim name As String = prog.programs(i).rgbChannels(j).Name
+                    Dim name As String = prog(i).rgbChannels(j).Name
                     Dim id As String = count.ToString()
                     Dim idSeq As String = i.ToString()
                     ' RGB channel numbers are stored multiplied by 4, so channel 3 is written as
                     ' 12. RGBW below uses the same factor.
-                    Dim chan As String = (prog.programs(i).rgbChannels(j).Channel * 4).ToString()
-                    Dim isGroup As String = prog.programs(i).rgbChannels(j).Group.ToString
+                    Dim chan As String = (prog(i).rgbChannels(j).Channel * 4).ToString()
+                    Dim isGroup As String = prog(i).rgbChannels(j).Group.ToString
 
                     cmd.CommandText = "INSERT INTO RGBChannels (idChannel, idSeq, Name, ChannelAddr, IsGroup) 
                  VALUES (" & id & "," & idSeq & ",@name," & chan & "," & isGroup & ")"
@@ -290,19 +290,19 @@ Partial Public Class TcpComunications
                     Dim calBlue As String
 
                     Dim k As Integer
-                    For k = 0 To prog.programs(i).rgbChannels(j).Points.Length() - 2
+                    For k = 0 To prog(i).rgbChannels(j).Points.Length() - 2
 
 
-                        decima = prog.programs(i).rgbChannels(j).Points(k).Decimas.ToString()
-                        notas = prog.programs(i).rgbChannels(j).Points(k).Notes
+                        decima = prog(i).rgbChannels(j).Points(k).Decimas.ToString()
+                        notas = prog(i).rgbChannels(j).Points(k).Notes
                         ' Value must hold at least three entries (R, G, B). The calibration values
                         ' are saved with every point, not once per channel.
-                        red = prog.programs(i).rgbChannels(j).Points(k).Value(0).ToString()
-                        green = prog.programs(i).rgbChannels(j).Points(k).Value(1).ToString()
-                        blue = prog.programs(i).rgbChannels(j).Points(k).Value(2).ToString()
-                        calRed = prog.programs(i).rgbChannels(j).Points(k).CalRED.ToString()
-                        calGreen = prog.programs(i).rgbChannels(j).Points(k).CalGREEN.ToString()
-                        calBlue = prog.programs(i).rgbChannels(j).Points(k).CalBLUE.ToString()
+                        red = prog(i).rgbChannels(j).Points(k).Value(0).ToString()
+                        green = prog(i).rgbChannels(j).Points(k).Value(1).ToString()
+                        blue = prog(i).rgbChannels(j).Points(k).Value(2).ToString()
+                        calRed = prog(i).rgbChannels(j).Points(k).CalRED.ToString()
+                        calGreen = prog(i).rgbChannels(j).Points(k).CalGREEN.ToString()
+                        calBlue = prog(i).rgbChannels(j).Points(k).CalBLUE.ToString()
 
                         cmdPointer.CommandText = "INSERT INTO RGBPoints(idChannel, Decima, R, G, B, Notas, AjusteROJO, AjusteVERDE, AjusteAZUL) 
                      VALUES (" & id & "," & decima & ",'" & red & "','" & green & "','" & blue & "',@notas,'" & calRed & "','" & calGreen & "','" & calBlue & "')"
@@ -321,16 +321,16 @@ Partial Public Class TcpComunications
                 statusBar.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateProgressBar))
 
-                For j = 0 To prog.programs(i).rgbwChannels.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).rgbwChannels.Length() - 1)) * j
+                For j = 0 To prog(i).rgbwChannels.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).rgbwChannels.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateRGBW))
 
-                    Dim name As String = prog.programs(i).rgbwChannels(j).Name
+                    Dim name As String = prog(i).rgbwChannels(j).Name
                     Dim id As String = count.ToString()
                     Dim idSeq As String = i.ToString()
-                    Dim chan As String = (prog.programs(i).rgbwChannels(j).Channel * 4).ToString()
-                    Dim isGroup As String = prog.programs(i).rgbwChannels(j).Group.ToString
+                    Dim chan As String = (prog(i).rgbwChannels(j).Channel * 4).ToString()
+                    Dim isGroup As String = prog(i).rgbwChannels(j).Group.ToString
 
                     cmd.CommandText = "INSERT INTO RGBWChannels (idChannel, idSeq, Name, ChannelAddr, IsGroup) 
                  VALUES (" & id & "," & idSeq & ",@name," & chan & "," & isGroup & ")"
@@ -350,18 +350,18 @@ Partial Public Class TcpComunications
                     Dim calBlue As String
 
                     Dim k As Integer
-                    For k = 0 To prog.programs(i).rgbwChannels(j).Points.Length() - 2
+                    For k = 0 To prog(i).rgbwChannels(j).Points.Length() - 2
 
-                        decima = prog.programs(i).rgbwChannels(j).Points(k).Decimas.ToString()
-                        notas = prog.programs(i).rgbwChannels(j).Points(k).Notes
-                        red = prog.programs(i).rgbwChannels(j).Points(k).Value(0).ToString()
-                        green = prog.programs(i).rgbwChannels(j).Points(k).Value(1).ToString()
-                        blue = prog.programs(i).rgbwChannels(j).Points(k).Value(2).ToString()
+                        decima = prog(i).rgbwChannels(j).Points(k).Decimas.ToString()
+                        notas = prog(i).rgbwChannels(j).Points(k).Notes
+                        red = prog(i).rgbwChannels(j).Points(k).Value(0).ToString()
+                        green = prog(i).rgbwChannels(j).Points(k).Value(1).ToString()
+                        blue = prog(i).rgbwChannels(j).Points(k).Value(2).ToString()
                         ' RGBW points need a fourth Value entry, which is stored in column W.
-                        write = prog.programs(i).rgbwChannels(j).Points(k).Value(3).ToString()
-                        calRed = prog.programs(i).rgbwChannels(j).Points(k).CalRED.ToString()
-                        calGreen = prog.programs(i).rgbwChannels(j).Points(k).CalGREEN.ToString()
-                        calBlue = prog.programs(i).rgbwChannels(j).Points(k).CalBLUE.ToString()
+                        write = prog(i).rgbwChannels(j).Points(k).Value(3).ToString()
+                        calRed = prog(i).rgbwChannels(j).Points(k).CalRED.ToString()
+                        calGreen = prog(i).rgbwChannels(j).Points(k).CalGREEN.ToString()
+                        calBlue = prog(i).rgbwChannels(j).Points(k).CalBLUE.ToString()
 
                         cmdPointer.CommandText = "INSERT INTO RGBWPoints(idChannel, Decima, R, G, B, W,Notas, AjusteROJO, AjusteVERDE, AjusteAZUL) 
                      VALUES (" & id & "," & decima & ",'" & red & "','" & green & "','" & blue & "','" & write & "',@notas,'" & calRed & "','" & calGreen & "','" & calBlue & "')"
@@ -380,20 +380,20 @@ Partial Public Class TcpComunications
                 statusBar.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.UpdateAudio))
 
-                For j = 0 To prog.programs(i).audios.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).audios.Length() - 1)) * j
+                For j = 0 To prog(i).audios.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).audios.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateAudio))
 
-                    Dim name As String = prog.programs(i).audios(j).Name
-                    Dim fullPath As String = prog.programs(i).audios(j).FileName
+                    Dim name As String = prog(i).audios(j).Name
+                    Dim fullPath As String = prog(i).audios(j).FileName
                     ' FileName keeps only the last path segment and File keeps the full path, so
                     ' C:\x\song.mp3 gives song.mp3. A Nothing path yields Nothing, which is stored
                     ' as an empty string.
                     Dim fileName = System.IO.Path.GetFileName(fullPath)
                     Dim idSeq As String = i.ToString()
                     Dim type = "Audio"
-                    Dim startTime As String = prog.programs(i).audios(j).StartTime.ToString()
+                    Dim startTime As String = prog(i).audios(j).StartTime.ToString()
 
                     ' Media rows carry idSeq but no idChannel, and TipoMedia separates audio from
                     ' video in the shared table.
@@ -412,17 +412,17 @@ Partial Public Class TcpComunications
                 statusBar.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Background, New Action(AddressOf statusBar.updateVideos))
 
-                For j = 0 To prog.programs(i).videos.Length() - 2
-                    statusBar.ProgressBarValue = progressCounter + (17 / (prog.programs(i).videos.Length() - 1)) * j
+                For j = 0 To prog(i).videos.Length() - 2
+                    statusBar.ProgressBarValue = progressCounter + (17 / (prog(i).videos.Length() - 1)) * j
                     statusBar.UpdateLayout()
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateVideo))
 
-                    Dim name As String = prog.programs(i).videos(j).Name
-                    Dim fullPath As String = prog.programs(i).videos(j).FileName
+                    Dim name As String = prog(i).videos(j).Name
+                    Dim fullPath As String = prog(i).videos(j).FileName
                     Dim fileName = System.IO.Path.GetFileName(fullPath)
                     Dim idSeq As String = i.ToString()
                     Dim type = "Video"
-                    Dim startTime As String = prog.programs(i).videos(j).StartTime.ToString()
+                    Dim startTime As String = prog(i).videos(j).StartTime.ToString()
 
                     cmd.CommandText = "INSERT INTO Media (idSeq, Name, FileName, File, TipoMedia, StartTime) 
                  VALUES (" & idSeq & ",@name,@fileName,@file,'" & type & "'," & startTime & ")"
@@ -440,17 +440,17 @@ Partial Public Class TcpComunications
                 Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Action(AddressOf statusBar.updateSeq))
 
                 Dim seqId As String = i.ToString()
-                Dim ciclic As String = prog.programs(i).Ciclic
-                Dim cilicDelay As String = CType(prog.programs(i).CiclicDelayTime, String)
-                Dim mode As String = prog.programs(i).Mode
-                Dim absInit As String = prog.programs(i).AbsoluteStartTime
-                Dim absEnd As String = prog.programs(i).AbsoluteEndTime
-                Dim modeAlim As String = prog.programs(i).ModoALIM
+                Dim ciclic As String = prog(i).Ciclic
+                Dim cilicDelay As String = CType(prog(i).CiclicDelayTime, String)
+                Dim mode As String = prog(i).Mode
+                Dim absInit As String = prog(i).AbsoluteStartTime
+                Dim absEnd As String = prog(i).AbsoluteEndTime
+                Dim modeAlim As String = prog(i).ModoALIM
                 Dim isEmpty As String
 
                 ' IsEmpty is stored as the text TRUE or FALSE. A sequence row is written even when
                 ' the sequence has no channels, so all seven sequences always get a row.
-                If prog.programs(i).getTotalChannels > 0 Then
+                If prog(i).getTotalChannels > 0 Then
                     isEmpty = "FALSE"
                 Else
                     isEmpty = "TRUE"

@@ -200,9 +200,9 @@ Partial Public Class TcpComunications
                                 Dim fs = New FileStream(DataBaseMediaFileName,
                                                          FileMode.Open, FileAccess.Read)
 
-                                ' The loop runs while Position is below Length - 1. Together with
-                                ' the ReDim below, this sends the whole file. A file of 0 or 1
-                                ' byte never enters the loop and sends no packets.
+                                ' The loop runs while Position is at most Length - 1, so while a byte
+                                ' is left. Together with the ReDim below, this sends the whole file.
+                                ' An empty file never enters the loop and sends no packets.
                                 Dim fileLenght As Int64 = fs.Length - 1 'per indicar el final del arxiu
 
                                 Dim filebytes(59999) As Byte
@@ -210,7 +210,7 @@ Partial Public Class TcpComunications
 
                                 ' The loop also stops as soon as a failure has set mStep to 20.
                                 ' The file is still closed after it.
-                                While ((fileLenght > fs.Position) And (mStep <> 20)) 'bucle 
+                                While ((fileLenght >= fs.Position) And (mStep <> 20)) 'bucle 
 
                                     'Enviar un trocito tamaño TamPaque
 
@@ -365,7 +365,7 @@ Partial Public Class TcpComunications
                                 Dim sendBytes As Integer
                                 Dim auxComptador As Integer = 0
 
-                                While ((fileLenght > fs.Position) And (mStep <> 20)) 'bucle 
+                                While ((fileLenght >= fs.Position) And (mStep <> 20)) 'bucle 
 
                                     'Enviar un trocito tamañó TamPaque
 
@@ -516,7 +516,7 @@ Partial Public Class TcpComunications
                             ' Both counters start at 0 so the first database chunk is read, not
                             ' treated as a retry.
                             processStep = 0
-                            While ((fileLenght > Media2fs.Position) And (mStep <> 20)) 'bucle 
+                            While ((fileLenght >= Media2fs.Position) And (mStep <> 20)) 'bucle 
 
 
                                 'Barres de progreso 
@@ -534,7 +534,7 @@ Partial Public Class TcpComunications
                                             ' The progress label switches to the database text.
                                             ' The value still starts from max_progressBar, where
                                             ' the media transfer left it.
-                                            dlgStatus.ProgressBarValue = CInt(max_progressBar + CInt(Media2fs.Position / fileLenght * 60000) / Media2fs.Position)
+                                            dlgStatus.ProgressBarValue = max_progressBar + CInt(Media2fs.Position / fileLenght * 1000)
                                             dlgStatus.lblGuardando.Content = "Copiando archivos de base de datos.. " & (dlgStatus.ProgressBarValue \ 10).ToString & "%"
                                             dlgStatus.UpdateLayout()
                                             Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, New Action(AddressOf dlgStatus.UpdateProgressBar))
@@ -598,6 +598,7 @@ Partial Public Class TcpComunications
 
                             If (ThreadRunning = False) Then
                                 If (ThreadSucces = True) Then
+                                    ThreadSucces = False
                                     SendDataBaseEnd()
 
                                     mStep = 16

@@ -14,7 +14,7 @@ Partial Public Class TcpComunications
             ' Set before the worker starts so that a second call cannot start a parallel exchange
             ' on the same stream.
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mRequestSendMultimedia(Filename, size))
+            ComunicationsThread = New System.Threading.Thread(Sub() mRequestSendMultimedia(Filename, size))
             ComunicationsThread.Start()
             ' Busy-waits until the worker finishes, so the Join below returns at once.
             While ComunicationsThread.IsAlive
@@ -26,7 +26,7 @@ Partial Public Class TcpComunications
     Public Sub SendMultimediaPacket(ByVal Packet() As Byte)
         If Not ThreadRunning Then
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mSendMultimediaPacket(Packet))
+            ComunicationsThread = New System.Threading.Thread(Sub() mSendMultimediaPacket(Packet))
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
             End While
@@ -35,7 +35,7 @@ Partial Public Class TcpComunications
                 ComunicationsThread.Join()
             Catch
                 Try
-                    Threading.Thread.Sleep(25)
+                    System.Threading.Thread.Sleep(25)
                     ComunicationsThread.Join()
                 Catch
 
@@ -47,7 +47,7 @@ Partial Public Class TcpComunications
     Public Sub SendMultimediaEnd()
         If Not ThreadRunning Then
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mSendMultimediaEnd())
+            ComunicationsThread = New System.Threading.Thread(Sub() mSendMultimediaEnd())
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
             End While
@@ -55,7 +55,7 @@ Partial Public Class TcpComunications
                 ComunicationsThread.Join()
             Catch
                 Try
-                    Threading.Thread.Sleep(25)
+                    System.Threading.Thread.Sleep(25)
                     ComunicationsThread.Join()
                 Catch
 
@@ -68,7 +68,7 @@ Partial Public Class TcpComunications
     Public Sub RequestSendDataBase(ByVal Filename As String)
         If Not ThreadRunning Then
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mRequestSendDataBase(Filename))
+            ComunicationsThread = New System.Threading.Thread(Sub() mRequestSendDataBase(Filename))
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
             End While
@@ -76,7 +76,7 @@ Partial Public Class TcpComunications
                 ComunicationsThread.Join()
             Catch
                 Try
-                    Threading.Thread.Sleep(25)
+                    System.Threading.Thread.Sleep(25)
                     ComunicationsThread.Join()
                 Catch
 
@@ -88,7 +88,7 @@ Partial Public Class TcpComunications
     Public Sub SendDataBasePacket(ByVal Packet() As Byte)
         If Not ThreadRunning Then
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mSendDataBasePacket(Packet))
+            ComunicationsThread = New System.Threading.Thread(Sub() mSendDataBasePacket(Packet))
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
             End While
@@ -96,7 +96,7 @@ Partial Public Class TcpComunications
                 ComunicationsThread.Join()
             Catch
                 Try
-                    Threading.Thread.Sleep(25)
+                    System.Threading.Thread.Sleep(25)
                     ComunicationsThread.Join()
                 Catch
 
@@ -108,7 +108,7 @@ Partial Public Class TcpComunications
     Public Sub SendDataBaseEnd()
         If Not ThreadRunning Then
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mSendDataBaseEnd())
+            ComunicationsThread = New System.Threading.Thread(Sub() mSendDataBaseEnd())
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
             End While
@@ -116,7 +116,7 @@ Partial Public Class TcpComunications
                 ComunicationsThread.Join()
             Catch
                 Try
-                    Threading.Thread.Sleep(25)
+                    System.Threading.Thread.Sleep(25)
                     ComunicationsThread.Join()
                 Catch
 
@@ -128,7 +128,7 @@ Partial Public Class TcpComunications
     Public Sub AskIfMediaExist(ByVal ProgName As String, ByVal FileName As String)
         If Not ThreadRunning Then
             ThreadRunning = True
-            ComunicationsThread = New Threading.Thread(Sub() mAskIfMediaExist(ProgName, FileName))
+            ComunicationsThread = New System.Threading.Thread(Sub() mAskIfMediaExist(ProgName, FileName))
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
             End While
@@ -136,7 +136,7 @@ Partial Public Class TcpComunications
                 ComunicationsThread.Join()
             Catch
                 Try
-                    Threading.Thread.Sleep(25)
+                    System.Threading.Thread.Sleep(25)
                     ComunicationsThread.Join()
                 Catch
 

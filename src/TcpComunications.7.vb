@@ -248,8 +248,9 @@ Partial Public Class TcpComunications
     ''' SSID "ab" and password "xyz": bytes 0-6 header, 7 = 2, 8-9 SSID, 10 = 0, 11 = 3, 12-14
     ''' password, 15 = 0, 16 checksum, 17 bytes in all.
     ''' </summary>
-    Private Sub mWifiConfiguration(SSID As String, Password As String)
+    Private Function mSendWIFIconfiguration(SSID As String, Password As String) As Boolean
         ThreadRunning = True
+        mSendWIFIconfiguration = False
         Static i As Byte = 0
         Static sw As Object = 0
         Dim CRC As Byte
@@ -343,7 +344,7 @@ Partial Public Class TcpComunications
                     End If
 
                 Case 2
-                    ThreadSucces = True
+                    mSendWIFIconfiguration = True
                     sw = 4
 
 
@@ -365,7 +366,7 @@ Partial Public Class TcpComunications
         i = 0
         ThreadRunning = False
 
-    End Sub
+    End Function
 
     Private Sub mRequestSendMultimedia(FileName As String, size As String)
         ThreadRunning = True
@@ -441,6 +442,393 @@ Partial Public Class TcpComunications
                     End Try
                     MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
 
+
+                Case 4
+            End Select
+
+        End While
+        sw = 0
+        i = 0
+        ThreadRunning = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Frame: "*S_P_MM", packet length high and low, the packet (60000 bytes, the last one the
+    ''' remainder), XOR of all bytes before it, one zero byte. Reply "#S_P_MM_OK".
+    ''' </summary>
+    Private Sub mSendMultimediaPacket(Packet() As Byte)
+        ThreadRunning = True
+        Static i As Byte = 0
+        Static sw As Object = 0
+        Dim CRC As Byte
+        Dim XOR_Result As Byte
+
+        While sw < 4
+            Select Case sw
+                Case 0
+                    If tcpClient.Connected Then
+                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_P_MM")
+                        ' Header, packet length (high, low), the packet, checksum, one zero byte.
+                        ReDim Preserve sendBytes(Packet.Length + 10)
+                        sendBytes(7) = CByte((Packet.Length And &HFF00) >> 8)
+                        sendBytes(8) = CByte(Packet.Length And &HFF)
+                        Packet.CopyTo(sendBytes, 9)
+                        XOR_Result = sendBytes(0)
+                        For iss = 1 To sendBytes.Length - 3
+                            CRC = XOR_Result Xor sendBytes(iss)
+                            XOR_Result = CRC
+                        Next
+                        sendBytes(sendBytes.Length - 2) = CRC
+                        Try
+                            networkStream.Write(sendBytes, 0, sendBytes.Length)
+                            sw = 1
+                        Catch ex As Exception
+                            Console.WriteLine(ex)
+                            sw = 3
+                        End Try
+                    Else
+                        sw = 3
+                    End If
+
+                Case 1
+                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
+                    Dim DTReceive As String
+                    Try
+                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
+                    Catch ex As Exception
+                        Console.WriteLine(ex)
+                        sw = 3
+                    End Try
+                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
+                    If DTReceive.Substring(0, 10).Equals("#S_P_MM_OK") Then
+                        sw = 2
+                    Else
+                        If i < 3 Then
+                            i += 1
+                            sw = 0
+                        Else
+                            i = 0
+                            sw = 3
+                        End If
+                    End If
+
+                Case 2
+                    ThreadSucces = True
+                    sw = 4
+
+                Case 3
+                    mIsConnected = False
+                    sw = 4
+                    Try
+                        networkStream.Close()
+                    Catch ex As Exception
+                        Console.WriteLine("networkstream already closed")
+                    End Try
+                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
+
+                Case 4
+            End Select
+
+        End While
+        sw = 0
+        i = 0
+        ThreadRunning = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Frame: "*S_E_MM" alone, after the last packet of a media file. Reply "#S_E_MM_OK".
+    ''' </summary>
+    Private Sub mSendMultimediaEnd()
+        ThreadRunning = True
+        Static i As Byte = 0
+        Static sw As Object = 0
+
+        While sw < 4
+            Select Case sw
+                Case 0
+                    If tcpClient.Connected Then
+                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_E_MM")
+                        Try
+                            networkStream.Write(sendBytes, 0, sendBytes.Length)
+                            sw = 1
+                        Catch ex As Exception
+                            Console.WriteLine(ex)
+                            sw = 3
+                        End Try
+                    Else
+                        sw = 3
+                    End If
+
+                Case 1
+                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
+                    Dim DTReceive As String
+                    Try
+                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
+                    Catch ex As Exception
+                        Console.WriteLine(ex)
+                        sw = 3
+                    End Try
+                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
+                    If DTReceive.Substring(0, 10).Equals("#S_E_MM_OK") Then
+                        sw = 2
+                    Else
+                        If i < 3 Then
+                            i += 1
+                            sw = 0
+                        Else
+                            i = 0
+                            sw = 3
+                        End If
+                    End If
+
+                Case 2
+                    ThreadSucces = True
+                    sw = 4
+
+                Case 3
+                    mIsConnected = False
+                    sw = 4
+                    Try
+                        networkStream.Close()
+                    Catch ex As Exception
+                        Console.WriteLine("networkstream already closed")
+                    End Try
+                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
+
+                Case 4
+            End Select
+
+        End While
+        sw = 0
+        i = 0
+        ThreadRunning = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Frame: "*S_N_DB", the name typed in dlgExport (UTF-8), "*", checksum, one zero byte, as in
+    ''' mRequestSendMultimedia. Reply "#S_N_DB_OK".
+    ''' </summary>
+    Private Sub mRequestSendDataBase(FileName As String)
+        ThreadRunning = True
+        Static i As Byte = 0
+        Static sw As Object = 0
+        Dim CRC As Byte
+        Dim XOR_Result As Byte
+
+        While sw < 4
+            Select Case sw
+                Case 0
+                    If tcpClient.Connected Then
+                        Dim sendBytes As Byte() = Encoding.UTF8.GetBytes("*S_N_DB" + FileName + "*")
+                        ReDim Preserve sendBytes(sendBytes.Length + 1)
+                        XOR_Result = sendBytes(0)
+                        For iss = 1 To sendBytes.Length - 3
+                            CRC = XOR_Result Xor sendBytes(iss)
+                            XOR_Result = CRC
+                        Next
+                        sendBytes(sendBytes.Length - 2) = CRC
+                        Try
+                            networkStream.Write(sendBytes, 0, sendBytes.Length)
+                            sw = 1
+                        Catch ex As Exception
+                            Console.WriteLine(ex)
+                            sw = 3
+                        End Try
+                    Else
+                        sw = 3
+                    End If
+
+                Case 1
+                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
+                    Dim DTReceive As String
+                    Try
+                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
+                    Catch ex As Exception
+                        Console.WriteLine(ex)
+                        sw = 3
+                    End Try
+                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
+                    If DTReceive.Substring(0, 10).Equals("#S_N_DB_OK") Then
+                        sw = 2
+                    Else
+                        If i < 3 Then
+                            i += 1
+                            sw = 0
+                        Else
+                            i = 0
+                            sw = 3
+                        End If
+                    End If
+
+                Case 2
+                    ThreadSucces = True
+                    sw = 4
+
+                Case 3
+                    mIsConnected = False
+                    sw = 4
+                    Try
+                        networkStream.Close()
+                    Catch ex As Exception
+                        Console.WriteLine("networkstream already closed")
+                    End Try
+                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
+
+                Case 4
+            End Select
+
+        End While
+        sw = 0
+        i = 0
+        ThreadRunning = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Same frame as mSendMultimediaPacket with the "*S_P_DB" header. Reply "#S_P_DB_OK".
+    ''' </summary>
+    Private Sub mSendDataBasePacket(Packet() As Byte)
+        ThreadRunning = True
+        Static i As Byte = 0
+        Static sw As Object = 0
+        Dim CRC As Byte
+        Dim XOR_Result As Byte
+
+        While sw < 4
+            Select Case sw
+                Case 0
+                    If tcpClient.Connected Then
+                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_P_DB")
+                        ' Header, packet length (high, low), the packet, checksum, one zero byte.
+                        ReDim Preserve sendBytes(Packet.Length + 10)
+                        sendBytes(7) = CByte((Packet.Length And &HFF00) >> 8)
+                        sendBytes(8) = CByte(Packet.Length And &HFF)
+                        Packet.CopyTo(sendBytes, 9)
+                        XOR_Result = sendBytes(0)
+                        For iss = 1 To sendBytes.Length - 3
+                            CRC = XOR_Result Xor sendBytes(iss)
+                            XOR_Result = CRC
+                        Next
+                        sendBytes(sendBytes.Length - 2) = CRC
+                        Try
+                            networkStream.Write(sendBytes, 0, sendBytes.Length)
+                            sw = 1
+                        Catch ex As Exception
+                            Console.WriteLine(ex)
+                            sw = 3
+                        End Try
+                    Else
+                        sw = 3
+                    End If
+
+                Case 1
+                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
+                    Dim DTReceive As String
+                    Try
+                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
+                    Catch ex As Exception
+                        Console.WriteLine(ex)
+                        sw = 3
+                    End Try
+                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
+                    If DTReceive.Substring(0, 10).Equals("#S_P_DB_OK") Then
+                        sw = 2
+                    Else
+                        If i < 3 Then
+                            i += 1
+                            sw = 0
+                        Else
+                            i = 0
+                            sw = 3
+                        End If
+                    End If
+
+                Case 2
+                    ThreadSucces = True
+                    sw = 4
+
+                Case 3
+                    mIsConnected = False
+                    sw = 4
+                    Try
+                        networkStream.Close()
+                    Catch ex As Exception
+                        Console.WriteLine("networkstream already closed")
+                    End Try
+                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
+
+                Case 4
+            End Select
+
+        End While
+        sw = 0
+        i = 0
+        ThreadRunning = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Frame: "*S_E_DB" alone, after the last database packet. Reply "#S_E_DB_OK".
+    ''' </summary>
+    Private Sub mSendDataBaseEnd()
+        ThreadRunning = True
+        Static i As Byte = 0
+        Static sw As Object = 0
+
+        While sw < 4
+            Select Case sw
+                Case 0
+                    If tcpClient.Connected Then
+                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_E_DB")
+                        Try
+                            networkStream.Write(sendBytes, 0, sendBytes.Length)
+                            sw = 1
+                        Catch ex As Exception
+                            Console.WriteLine(ex)
+                            sw = 3
+                        End Try
+                    Else
+                        sw = 3
+                    End If
+
+                Case 1
+                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
+                    Dim DTReceive As String
+                    Try
+                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
+                    Catch ex As Exception
+                        Console.WriteLine(ex)
+                        sw = 3
+                    End Try
+                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
+                    If DTReceive.Substring(0, 10).Equals("#S_E_DB_OK") Then
+                        sw = 2
+                    Else
+                        If i < 3 Then
+                            i += 1
+                            sw = 0
+                        Else
+                            i = 0
+                            sw = 3
+                        End If
+                    End If
+
+                Case 2
+                    ThreadSucces = True
+                    sw = 4
+
+                Case 3
+                    mIsConnected = False
+                    sw = 4
+                    Try
+                        networkStream.Close()
+                    Catch ex As Exception
+                        Console.WriteLine("networkstream already closed")
+                    End Try
+                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
 
                 Case 4
             End Select

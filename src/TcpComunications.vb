@@ -245,14 +245,11 @@ Partial Public Class TcpComunications
     End Sub
 
     ''' <summary>
-    ''' Row 0 holds PWM codes (1000 + index), row 1 RGB (2000 + index) and row 2 RGBW (3000 +
-    ''' index). RGB channel 4 is stored as 2004. Every code is at least 1000, so zero cells are
-    ''' unused.
+    ''' Row 0 holds PWM, row 1 RGB and row 2 RGBW channels, each coded as 1000 + index, the code
+    ''' dlgAlvimexInfo reads. RGB channel 4 is stored as 1004 in row 1. Every code is at least
+    ''' 1000, so zero cells are unused.
     ''' </summary>
     Public Function ComprobarAlvimex(ByVal prog As cProgram) As Integer(,)
-        '1xxx PWM
-        '2xxx RGB
-        '3xxx RGBW
         Dim canales As Integer(,) = New Integer(2, 0) {}
 
         Dim puntoactual = 0
@@ -289,7 +286,7 @@ Partial Public Class TcpComunications
                             ReDim Preserve canales(2, puntoactual)
                         End If
 
-                        canales(1, puntoactual - 1) = 2000 + i
+                        canales(1, puntoactual - 1) = 1000 + i
                         ' A channel is listed once even if several of its components differ.
                         Exit For
 
@@ -314,7 +311,7 @@ Partial Public Class TcpComunications
                             ReDim Preserve canales(2, puntoactual)
 
                         End If
-                        canales(2, puntoactual - 1) = 3000 + i
+                        canales(2, puntoactual - 1) = 1000 + i
                         Exit For
 
                     End If

@@ -38,19 +38,19 @@ Public Class dlgAlvimexInfo
 
         For i = 0 To Incoherencia.Length / 3 - 1
             If Incoherencia(0, i) >= 1000 Then
-                textBox.Text += "Canal PWM:" & vbTab & prog.pwmChannels(Incoherencia(0, i) - 1000).Name & vbCrLf
+                textBox.Text += "Canal PWM:" & vbTab & prog(0).pwmChannels(Incoherencia(0, i) - 1000).Name & vbCrLf
             End If
         Next
 
         For i = 0 To Incoherencia.Length / 3 - 1
             If Incoherencia(1, i) >= 1000 Then
-                textBox.Text += "Canal RGB:" & vbTab & prog.rgbChannels(Incoherencia(1, i) - 1000).Name & vbCrLf
+                textBox.Text += "Canal RGB:" & vbTab & prog(0).rgbChannels(Incoherencia(1, i) - 1000).Name & vbCrLf
             End If
         Next
 
         For i = 0 To Incoherencia.Length / 3 - 1
             If Incoherencia(2, i) >= 1000 Then
-                textBox.Text += "Canal RGBW:" & vbTab & prog.rgbwChannels(Incoherencia(2, i) - 1000).Name & vbCrLf
+                textBox.Text += "Canal RGBW:" & vbTab & prog(0).rgbwChannels(Incoherencia(2, i) - 1000).Name & vbCrLf
             End If
         Next
     End Sub

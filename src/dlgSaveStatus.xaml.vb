@@ -21,6 +21,44 @@ Public Class dlgSaveStatus
         End Set
     End Property
 
+    ' Run through the dispatcher right after ProgressBarValue is set. Each one only refreshes the
+    ' bar and leaves lblGuardando as the caller set it.
+    Public Sub Update()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateProgressBar()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateGroups()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateRGB()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateRGBW()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateAudio()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateVideos()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateVideo()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
+    Public Sub UpdateSeq()
+        ProgressSave.Value = mProgressBarValue
+    End Sub
+
     Private Sub ProgressBar_ValueChanged(sender As System.Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double))
 
     End Sub
