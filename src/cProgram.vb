@@ -167,6 +167,7 @@ Public Class cProgram
         Dim origenGrupos() As String
         Dim G As String
         Dim outP() As cOutputState
+        Dim gOffset As Integer = Sequences(dest).Groups.Length - 1
 
         'PRIMERO LOS VOD
         Dim vods(Sequences(currSequence).videos.Length - 2) As cVideo
@@ -180,10 +181,9 @@ Public Class cProgram
         ReDim origenPWM(Sequences(currSequence).pwmChannels.Length - 2)
         For i = 0 To Sequences(currSequence).pwmChannels.Length - 2
             pwmC = Sequences(currSequence).pwmChannels(i)
-            ' Group is copied as the same index, so dest must carry the same group list for it to
-            ' mean the same group.
+            ' The copied groups are appended after dest's own, so group numbers move up by gOffset.
             origenPWM(i) = New cPWMChannel(pwmC.Channel, pwmC.Name, pwmC.IsDMX)
-            origenPWM(i).Group = pwmC.Group
+            origenPWM(i).Group = If(pwmC.Group < 0, -1, pwmC.Group + gOffset)
             ReDim pwmP(pwmC.Points.Length - 2)
             For j = 0 To pwmC.Points.Length - 2
                 pwmP(j) = New cPWMPoint(pwmC.Points(j).Decimas, pwmC.Points(j).Value, pwmC.Points(j).Notes)
@@ -197,7 +197,7 @@ Public Class cProgram
         For i = 0 To Sequences(currSequence).rgbChannels.Length - 2
             rgbC = Sequences(currSequence).rgbChannels(i)
             origenRGB(i) = New cRGBChannel(rgbC.Channel, rgbC.Name)
-            origenRGB(i).Group = rgbC.Group
+            origenRGB(i).Group = If(rgbC.Group < 0, -1, rgbC.Group + gOffset)
             ReDim rgbP(rgbC.Points.Length - 2)
             For j = 0 To rgbC.Points.Length - 2
                 rgbP(j) = New cRGBPoint(rgbC.Points(j).Decimas, rgbC.Points(j).Value(0), rgbC.Points(j).Value(1), rgbC.Points(j).Value(2), rgbC.Points(j).Notes, rgbC.Points(j).CalRED, rgbC.Points(j).CalGREEN, rgbC.Points(j).CalBLUE)
@@ -211,7 +211,7 @@ Public Class cProgram
         For i = 0 To Sequences(currSequence).rgbwChannels.Length - 2
             rgbwC = Sequences(currSequence).rgbwChannels(i)
             origenRGBW(i) = New cRGBWChannel(rgbwC.Channel, rgbwC.Name)
-            origenRGBW(i).Group = rgbwC.Group
+            origenRGBW(i).Group = If(rgbwC.Group < 0, -1, rgbwC.Group + gOffset)
             ReDim rgbwP(rgbwC.Points.Length - 2)
             For j = 0 To rgbwC.Points.Length - 2
                 rgbwP(j) = New cRGBWPoint(rgbwC.Points(j).Decimas, rgbwC.Points(j).Value(0), rgbwC.Points(j).Value(1), rgbwC.Points(j).Value(2), rgbwC.Points(j).Value(3), rgbwC.Points(j).Notes, rgbwC.Points(j).CalRED, rgbwC.Points(j).CalGREEN, rgbwC.Points(j).CalBLUE)
@@ -225,7 +225,7 @@ Public Class cProgram
         For i = 0 To Sequences(currSequence).outChannels.Length - 2
             outC = Sequences(currSequence).outChannels(i)
             origenOutput(i) = New cOutputChannel(outC.Channel, outC.Name)
-            origenOutput(i).Group = outC.Group
+            origenOutput(i).Group = If(outC.Group < 0, -1, outC.Group + gOffset)
             ReDim outP(outC.States.Length - 2)
             For j = 0 To outC.States.Length - 2
                 outP(j) = New cOutputState(outC.States(j).Decimas, outC.States(j).State, outC.States(j).Notes)
@@ -250,8 +250,8 @@ Public Class cProgram
     ''' True.
     ''' </summary>
     Public Sub CloneSeqToNewSeq(dest As cSequence, SaveMedia As Boolean)
-        ' Array.Clear sets every group entry to Nothing but keeps the array length.
-        System.Array.Clear(dest.Groups, 0, dest.Groups.Length)
+        ' dest's groups are reset to the spare slot alone, so the copied names keep their indexes.
+        dest.Groups = New String(0) {}
         Dim origenPWM() As cPWMChannel
         Dim pwmC As cPWMChannel
         Dim pwmP() As cPWMPoint
@@ -364,35 +364,32 @@ Public Class cProgram
     End Sub
 
     ''' <summary>
-    ''' Removes the channels and media of sequence n. ClearConfig runs first on all seven sequences,
-    ''' whatever n is.
+    ''' Clears the settings of sequence n (ClearConfig), then removes its channels and media.
     ''' </summary>
     Public Sub resetSequence(n As Integer)
-        For j = 0 To 6
-            Sequences(j).ClearConfig()
-        Next
+        Sequences(n).ClearConfig()
 
         For i = 0 To Sequences(n).pwmChannels.Length - 2
-            Sequences(n).removePWMChannel(i)
+            Sequences(n).removePWMChannel(0)
         Next
         For i = 0 To Sequences(n).rgbChannels.Length - 2
-            Sequences(n).removeRGBChannel(i)
+            Sequences(n).removeRGBChannel(0)
         Next
         For i = 0 To Sequences(n).rgbwChannels.Length - 2
-            Sequences(n).removeRGBWChannel(i)
+            Sequences(n).removeRGBWChannel(0)
         Next
         For i = 0 To Sequences(n).outChannels.Length - 2
-            Sequences(n).removeOutputChannel(i)
+            Sequences(n).removeOutputChannel(0)
         Next
         For i = 0 To Sequences(n).inChannels.Length - 2
-            Sequences(n).removeInputChannel(i)
+            Sequences(n).removeInputChannel(0)
         Next
         For i = 0 To Sequences(n).audios.Length - 2
-            Sequences(n).removeAudio(i)
+            Sequences(n).removeAudio(0)
             Sequences(n).SecuenceHaveMedia = 0
         Next
         For i = 0 To Sequences(n).videos.Length - 2
-            Sequences(n).removeVideo(i)
+            Sequences(n).removeVideo(0)
         Next
     End Sub
 

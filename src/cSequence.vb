@@ -519,8 +519,8 @@ Public Class cSequence
     End Sub
     ''' <summary>
     ''' An RGB channel number is taken if any RGB or RGBW channel already uses the same number. It
-    ''' is also taken if a PWM channel lies in its block of three. Example: RGB 2 conflicts with PWM
-    ''' 6 to 8.
+    ''' is also taken if a PWM channel lies in its block of four. Example: RGB 2 conflicts with PWM
+    ''' 8 to 11.
     ''' </summary>
     Public Function isRGBChannelFree(ByVal ch As Byte) As Boolean    'Esto me devuelve si el canal esta usado y es RGB
         For i As Integer = 0 To Me.mRGBs.Length - 2
@@ -534,7 +534,7 @@ Public Class cSequence
             End If
         Next
         For i As Integer = 0 To Me.mPWMs.Length - 2
-            If Me.mPWMs(i).Channel >= (ch * 3) And Me.mPWMs(i).Channel < ((ch + 1) * 3) Then
+            If Me.mPWMs(i).Channel >= (ch * 4) And Me.mPWMs(i).Channel < ((ch + 1) * 4) Then
                 Return False
             End If
         Next
@@ -784,31 +784,37 @@ Public Class cSequence
         Return cont
     End Function
     ''' <summary>
-    ''' Moves the later entries down one place, then drops the last slot so the spare slot remains.
+    ''' ch is a place in the getter's order, the one the channel list shows, so that order is
+    ''' stored first. The later entries then move down one place, and the last slot is dropped so
+    ''' the spare slot remains.
     ''' </summary>
     Public Sub removePWMChannel(ByVal ch As Integer)
-        For i As Integer = ch To Me.pwmChannels.Length - 2
-            Me.pwmChannels(i) = Me.pwmChannels(i + 1)
+        Me.mPWMs = Me.pwmChannels
+        For i As Integer = ch To Me.mPWMs.Length - 2
+            Me.mPWMs(i) = Me.mPWMs(i + 1)
         Next
-        ReDim Preserve Me.pwmChannels(Me.pwmChannels.Length - 2)
+        ReDim Preserve Me.mPWMs(Me.mPWMs.Length - 2)
     End Sub
     Public Sub removeRGBChannel(ByVal ch As Integer)
-        For i As Integer = ch To Me.rgbChannels.Length - 2
-            Me.rgbChannels(i) = Me.rgbChannels(i + 1)
+        Me.mRGBs = Me.rgbChannels
+        For i As Integer = ch To Me.mRGBs.Length - 2
+            Me.mRGBs(i) = Me.mRGBs(i + 1)
         Next
-        ReDim Preserve Me.rgbChannels(Me.rgbChannels.Length - 2)
+        ReDim Preserve Me.mRGBs(Me.mRGBs.Length - 2)
     End Sub
     Public Sub removeRGBWChannel(ByVal ch As Integer)
-        For i As Integer = ch To Me.rgbwChannels.Length - 2
-            Me.rgbwChannels(i) = Me.rgbwChannels(i + 1)
+        Me.mRGBWs = Me.rgbwChannels
+        For i As Integer = ch To Me.mRGBWs.Length - 2
+            Me.mRGBWs(i) = Me.mRGBWs(i + 1)
         Next
-        ReDim Preserve Me.rgbwChannels(Me.rgbwChannels.Length - 2)
+        ReDim Preserve Me.mRGBWs(Me.mRGBWs.Length - 2)
     End Sub
     Public Sub removeOutputChannel(ByVal ch As Integer)
-        For i As Integer = ch To Me.outChannels.Length - 2
-            Me.outChannels(i) = Me.outChannels(i + 1)
+        Me.mOuts = Me.outChannels
+        For i As Integer = ch To Me.mOuts.Length - 2
+            Me.mOuts(i) = Me.mOuts(i + 1)
         Next
-        ReDim Preserve Me.outChannels(Me.outChannels.Length - 2)
+        ReDim Preserve Me.mOuts(Me.mOuts.Length - 2)
     End Sub
     Public Sub removeInputChannel(ByVal ch As Integer)
         For i As Integer = ch To Me.inChannels.Length - 2
@@ -888,8 +894,6 @@ Public Class cSequence
             If Me.audios.Length > 1 Then
                 If endTenth < (Me.audios(Me.audios.Length - 2).StartTime + Me.audios(Me.audios.Length - 2).Duration) Then
                     endTenth = (Me.audios(Me.audios.Length - 2).StartTime + Me.audios(Me.audios.Length - 2).Duration)
-                Else
-                    endTenth = 0
                 End If
             End If
             For channel = 0 To Me.pwmChannels.Length - 2

@@ -39,7 +39,7 @@ Public Class cVideo
             ' The format strings keep ffprobe's leading space and any profile text in parentheses,
             ' so these are substring tests, not exact matches.
             If mVideoFormat.Contains("h264") Or mVideoFormat.Contains("mp4") Or mVideoFormat.Contains("mpeg4") Then
-                If mAudioFormat.Contains("mp3") Or mAudioFormat.Contains("mp4a") Then
+                If mAudioStreams = 0 OrElse (mAudioFormat.Contains("mp3") Or mAudioFormat.Contains("mp4a")) Then
                     If mVideoStreams = 1 Then
 
                         If (mAudioStreams <= 1) Then

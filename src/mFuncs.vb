@@ -37,14 +37,15 @@ Module mFuncs
 	End Function
 
 	''' <summary>
-	''' Fields are hours, minutes, seconds and tenths, all separated by colons. Missing or blank
-	''' fields count as 0, so "1:15:29:6" gives 45296.
+	''' Fields are hours, minutes, seconds and tenths, separated by colons or by the comma that
+	''' tenths2String writes. Missing or blank fields count as 0, so "1:15:29:6" and "01:15:29,6"
+	''' both give 45296.
 	''' </summary>
 	Function str2Tenths(ByVal time As String) As Long
 		If time = "" Then
 			Return 0L
 		Else
-			Dim sp = time.Split(":")
+			Dim sp = time.Split(":"c, ","c)
 			Dim Hrs, Min, Sec, Cnt As Integer
 
 			If sp.Length > 0 Then
