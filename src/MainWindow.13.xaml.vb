@@ -453,7 +453,10 @@ Partial Public Class MainWindow
         WaitAfterPlayerAction = True
         sliderTime.Value = 0
 
-        If Comunication.SendProgramByTCP(prog) Then
+        Comunication.Uploading = True
+        Dim enviado As Boolean = Comunication.SendProgramByTCP(prog)
+        Comunication.Uploading = False
+        If enviado Then
             MessageBox.Show(lang.rm.GetString("msgBoxText4"), lang.rm.GetString("msgBoxTitle3"), MessageBoxButton.OK, MessageBoxImage.Asterisk)
         Else
             MessageBox.Show(lang.rm.GetString("msgBoxText5"), lang.rm.GetString("msgBoxTitle3"), MessageBoxButton.OK, MessageBoxImage.Exclamation)

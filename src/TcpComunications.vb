@@ -17,6 +17,7 @@ Partial Public Class TcpComunications
     Private ThreadRunning As Boolean = False
     Private ThreadSucces As Boolean = False
     Public connecting As Boolean = False
+    Public Uploading As Boolean = False ' No pings while a program is being sent
 
     Public Property IPserver() As String
         Get
@@ -129,7 +130,7 @@ Partial Public Class TcpComunications
     End Sub
 
     Public Sub SendPing()
-        If (ThreadRunning = False) Then
+        If (ThreadRunning = False And Not Uploading) Then
             ' Unlike the other commands, this returns at once without waiting for the ping to
             ' finish.
             ComunicationsThread = New Thread(Sub() mSendPing())
