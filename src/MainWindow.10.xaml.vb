@@ -328,6 +328,7 @@ Partial Public Class MainWindow
             ' only when the user accepts.
             prog = dlg.GetProg
             SaveChangesInUndoChangesArray()
+            ProgramChanged = True
             refreshChannelList()
         End If
     End Sub
@@ -400,6 +401,7 @@ Partial Public Class MainWindow
         End Select
 
         SaveChangesInUndoChangesArray()
+        ProgramChanged = True
         refreshChannel()
         refreshChannelList()
     End Sub
@@ -464,30 +466,37 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub copySeq2Mon(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(0)
+        ProgramChanged = True
     End Sub
 
     Private Sub copySeq2Tue(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(1)
+        ProgramChanged = True
     End Sub
 
     Private Sub copySeq2Wed(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(2)
+        ProgramChanged = True
     End Sub
 
     Private Sub copySeq2Thu(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(3)
+        ProgramChanged = True
     End Sub
 
     Private Sub copySeq2Fri(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(4)
+        ProgramChanged = True
     End Sub
 
     Private Sub copySeq2Sat(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(5)
+        ProgramChanged = True
     End Sub
 
     Private Sub copySeq2Sun(ByVal sender As Object, ByVal e As RoutedEventArgs)
         prog.CloneSeq(6)
+        ProgramChanged = True
     End Sub
 
     ''' <summary>
@@ -502,6 +511,7 @@ Partial Public Class MainWindow
                 prog.CloneSeq(f)
             End If
         Next
+        ProgramChanged = True
     End Sub
 
 
@@ -518,7 +528,7 @@ Partial Public Class MainWindow
 
         ' An undo step is recorded only when the dialog reports changes, but the list is redrawn
         ' in every case.
-        If dialog.mustSave = True Then SaveChangesInUndoChangesArray()
+        If dialog.mustSave = True Then SaveChangesInUndoChangesArray() : ProgramChanged = True
         refreshChannelList()
 
     End Sub
@@ -561,6 +571,7 @@ Partial Public Class MainWindow
 
             prog(prog.currSequence).CiclicDelayTime = dialog.CyclicDelayTenths
             SaveChangesInUndoChangesArray()
+            ProgramChanged = True
         End If
 
     End Sub

@@ -535,7 +535,7 @@ Partial Public Class MainWindow
         ' Rows start 35 px below the top of the list and are mChannelHeight tall. With a height of
         ' 20, a click at Y 95 gives (95 - 35) / 20 = row 3. Rows are numbered across all types in
         ' the order PWM, RGB, RGBW, OUT.
-        c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35)) / mChannelHeight
+        c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
         ' Clicks above the first row or below the last give -1. The top 28 px hold the media row
         ' when a video or audio is attached (Length = 2). A click there leaves the selection as it
         ' was.
@@ -549,7 +549,7 @@ Partial Public Class MainWindow
         ElseIf (Math.Floor(e.GetPosition(canvasChannelList).Y) < 28 And (prog(prog.currSequence).videos.Length = 2 Or prog(prog.currSequence).audios.Length = 2)) Then
             'No se actualiza el canal
         Else
-            c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35)) / mChannelHeight
+            c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
             If (c2 < 0) Then
                 c2 = 0
             ElseIf (c2 > prog(prog.currSequence).getTotalChannels() - 1) Then
@@ -651,7 +651,7 @@ Partial Public Class MainWindow
             Call cmdModifyMEIDA()
         Else
             'Se accede a los canales de pwm,rgb...
-            c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35)) / mChannelHeight
+            c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
             ' Rows out of range leave the current selection unchanged and open no dialog.
             If (c2 < 0) Then
                 'do nothing

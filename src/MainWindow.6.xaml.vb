@@ -186,7 +186,7 @@ Partial Public Class MainWindow
 			ContadorDobleClick = 0
 
 		Else
-			If IsInPWMPoint(e) > -1 Or IsInRGBPoint(e) > -1 Or IsInRGBWPoint(e)(0) > -1 Or IsInRGBWPoint(e)(1) > -1 Or IsInOUTPoint(e) > -1 Then SaveChangesInUndoChangesArray()
+			If IsInPWMPoint(e) > -1 Or IsInRGBPoint(e) > -1 Or IsInRGBWPoint(e)(0) > -1 Or IsInOUTPoint(e) > -1 Then SaveChangesInUndoChangesArray()
 		End If
 		refreshChannelList()
 	End Sub
@@ -384,6 +384,7 @@ Partial Public Class MainWindow
 									Else
 										pwmp(pwmp.Length - 2).Value = pwmp(0).Value
 									End If
+									ProgramChanged = True
 								End If
 							End If
 						End If
@@ -414,6 +415,7 @@ Partial Public Class MainWindow
 									Else
 										rgbp(rgbp.Length - 2).Value = rgbp(0).Value
 									End If
+									ProgramChanged = True
 								End If
 							End If
 						End If
@@ -443,6 +445,7 @@ Partial Public Class MainWindow
 									Else
 										rgbwp(rgbwp.Length - 2).Value = rgbwp(0).Value
 									End If
+									ProgramChanged = True
 								End If
 							End If
 						End If
@@ -464,6 +467,7 @@ Partial Public Class MainWindow
 									Else
 										outp(outp.Length - 2).State = outp(0).State
 									End If
+									ProgramChanged = True
 								End If
 							End If
 						End If

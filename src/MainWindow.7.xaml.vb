@@ -369,9 +369,7 @@ Partial Public Class MainWindow
 
         VectorPoints = prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points
 
-        ' And binds tighter than Or here too, so reaching either edge for the first time also
-        ' enters this block.
-        If Me.PointToMove(0) <> -1 Or xActual = 0 And xOrig <> 0 Or (xActual = convertXtoDecimas(canvasChannelGraph.Width) And xOrig <> convertXtoDecimas(canvasChannelGraph.Width)) Then
+        If Me.PointToMove(0) <> -1 Then
             If PointToMove(0) = 0 Then
                 xLastpoint = 0
             Else

@@ -130,11 +130,12 @@ Partial Public Class MainWindow
                         ' the dialog opened.
                         prog.Sequences(prog.currSequence).pwmChannels(prog.currSubChannel).removePoint(points(posOfPoint))
                     Else
-                        ' The shift below is added on top of this new time, because the shifted
-                        ' range starts at posOfPoint itself.
-                        prog.Sequences(prog.currSequence).pwmChannels(prog.currSubChannel).Points(posOfPoint).Decimas = str2Tenths(frm.Hour)
                         prog.Sequences(prog.currSequence).pwmChannels(prog.currSubChannel).Points(posOfPoint).Value = frm.value
                         prog.Sequences(prog.currSequence).pwmChannels(prog.currSubChannel).Points(posOfPoint).Notes = frm.Notes
+                        ' The time is written last: Points comes back sorted by time, so a new time
+                        ' could put another point at posOfPoint. The shift below is added on top of
+                        ' this new time, because the shifted range starts at posOfPoint itself.
+                        prog.Sequences(prog.currSequence).pwmChannels(prog.currSubChannel).Points(posOfPoint).Decimas = str2Tenths(frm.Hour)
                         ' The shift is entered in seconds and stored in tenths, so -2 moves each
                         ' point by -20. Both directions cover posOfPoint through Length - 2, so
                         ' the final point keeps its time.
@@ -307,7 +308,6 @@ Partial Public Class MainWindow
                     If frm.Delete = True Then
                         prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).removePoint(points(posOfPoint))
                     Else
-                        prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).Decimas = str2Tenths(frm.Hour)
                         'Se procesa el color
                         prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).Value = frm.RGBColor
                         prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).Notes = frm.Notes
@@ -316,6 +316,8 @@ Partial Public Class MainWindow
                         prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).CalRED = frm.RGBAdjustRojo
                         prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).CalGREEN = frm.RGBAdjustVerde
                         prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).CalBLUE = frm.RGBAdjustAzul
+                        ' As for PWM, the time goes last so the lines above reach the edited point.
+                        prog.Sequences(prog.currSequence).rgbChannels(prog.currSubChannel).Points(posOfPoint).Decimas = str2Tenths(frm.Hour)
 
                         ' The same shift rule as for PWM applies: seconds times 10, covering
                         ' posOfPoint through Length - 2, with the iteration order set by the sign.

@@ -168,12 +168,14 @@ Partial Public Class MainWindow
                         prog(prog.currSequence).rgbwChannels(prog.currSubChannel).removePoint(tmpRGBWPoint(indexPoint))
                     Else
                         'si no se eliminar se modifica
-                        prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).Decimas = str2Tenths(frmAddRGBWPoint.Hour)
                         prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).Value = frmAddRGBWPoint.RGBWColor
                         prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).Notes = frmAddRGBWPoint.Notes
                         prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).CalRED = frmAddRGBWPoint.RGBWAdjustRojo
                         prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).CalGREEN = frmAddRGBWPoint.RGBWAdjustVerde
                         prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).CalBLUE = frmAddRGBWPoint.RGBWAdjustAzul
+                        ' The time goes last: Points comes back sorted by time, so a new time could
+                        ' put another point at indexPoint before the lines above ran.
+                        prog(prog.currSequence).rgbwChannels(prog.currSubChannel).Points(indexPoint).Decimas = str2Tenths(frmAddRGBWPoint.Hour)
                         'desplazamos todos los puntos situados a la derecha de la ubicacion que estamos cambiado
                         If frmAddRGBWPoint.SegundosAdesplazar.Value <> 0 Then
                             If frmAddRGBWPoint.SegundosAdesplazar.Value < 0 Then
@@ -337,9 +339,10 @@ Partial Public Class MainWindow
                         prog(prog.currSequence).outChannels(prog.currSubChannel).removeState(tmpOutState(indexOfPoint))
                     Else
                         'si no se eliminar se modifica
-                        prog(prog.currSequence).outChannels(prog.currSubChannel).States(indexOfPoint).Decimas = str2Tenths(frmAddOut.Hour)
                         prog(prog.currSequence).outChannels(prog.currSubChannel).States(indexOfPoint).State = frmAddOut.State
                         prog(prog.currSequence).outChannels(prog.currSubChannel).States(indexOfPoint).Notes = frmAddOut.Notes
+                        ' The time goes last: States comes back sorted by time.
+                        prog(prog.currSequence).outChannels(prog.currSubChannel).States(indexOfPoint).Decimas = str2Tenths(frmAddOut.Hour)
                         'desplazamos todos los puntos situados a la derecha de la ubicacion que estamos cambiado
                         If frmAddOut.SegundosAdesplazar.Value <> 0 Then
                             If frmAddOut.SegundosAdesplazar.Value < 0 Then

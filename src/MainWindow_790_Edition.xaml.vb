@@ -133,6 +133,7 @@ Partial Public Class MainWindow
                 ' The delay is recorded as one undo step only after every channel type has been
                 ' shifted.
                 SaveChangesInUndoChangesArray()
+                ProgramChanged = True
                 Me.refreshChannelList()         'Me suministra una referencia a la ventana
                 Me.refreshChannel()
             End If
@@ -476,6 +477,7 @@ Partial Public Class MainWindow
             ' or the reload would use the snapshot from before the copy.
             undoCmd()
             redoCmd()
+            ProgramChanged = True
         End If
     End Sub
 

@@ -55,7 +55,7 @@ Partial Public Class dlgAddOutPoint
 
     Property Hour() As String
         Get
-            Return TimePickerOUT.Value.Value.ToLongTimeString + ":" + TimePickerDS.Value.ToString
+            Return TimePickerOUT.Value.Value.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) + ":" + TimePickerDS.Value.ToString
         End Get
         Set(ByVal Value As String)
             ' The text must have at least 10 characters in the form the getter builds.

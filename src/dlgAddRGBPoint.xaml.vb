@@ -99,13 +99,13 @@ Public Class dlgAddRGBPoint
         End Set
     End Property
     ''' <summary>
-    ''' Format is the long time string, a colon, then one tenths digit, e.g. "00:01:30:5". The
+    ''' Format is the time as HH:mm:ss, a colon, then one tenths digit, e.g. "00:01:30:5". The
     ''' setter reads the first 8 characters as the time and the character at index 9 as the tenths.
     ''' It expects that layout.
     ''' </summary>
     Public Property Hour As String
         Get
-            Return TimePickerRGB.Value.Value.ToLongTimeString & ":" & TimePickerDS.Value.ToString
+            Return TimePickerRGB.Value.Value.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & ":" & TimePickerDS.Value.ToString
         End Get
         Set(value As String)
             TimePickerRGB.Value = CType(value.Substring(0, 8), Date)

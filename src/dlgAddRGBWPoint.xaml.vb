@@ -142,7 +142,7 @@ Public Class dlgAddRGBWPoint
     ''' </summary>
     Public Property Hour() As String
         Get
-            Return TimePickerRGBW.Value.Value.ToLongTimeString & ":" & (TimePickerDS.Value).ToString
+            Return TimePickerRGBW.Value.Value.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & ":" & (TimePickerDS.Value).ToString
         End Get
         Set(ByVal value As String)
             'Get hour of the point to add

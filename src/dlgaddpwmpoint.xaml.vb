@@ -68,12 +68,12 @@ Public Class dlgAddPWMPoint
     End Property
 
     ''' <summary>
-    ''' The getter gives the long time string, a colon and the tenths digit. The setter expects
+    ''' The getter gives the time as HH:mm:ss, a colon and the tenths digit. The setter expects
     ''' "hh:mm:ss", one separator character and one digit, for example "12:30:05:7".
     ''' </summary>
     Public Property Hour() As String
         Get
-            Return TimePickerRGB.Value.Value.ToLongTimeString & ":" & TimePickerDS.Value.ToString
+            Return TimePickerRGB.Value.Value.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & ":" & TimePickerDS.Value.ToString
         End Get
         Set(ByVal value As String)
             TimePickerRGB.Value = CDate(value.Substring(0, 8))
