@@ -349,6 +349,12 @@ Public Class cProgram
             dest.addOutputChannel(origenOutput(i))
         Next
 
+        'ENTRADAS: the dialogs write into the action arrays, so the copy gets its own
+        For i = 0 To Sequences(currSequence).inChannels.Length - 2
+            Dim inC As cInputChannel = Sequences(currSequence).inChannels(i)
+            dest.addInputChannel(New cInputChannel(inC.Channel, inC.Name, inC.Actions.Clone(), inC.ActivateAtTenth.Clone()))
+        Next
+
         'GRUPOS
         ReDim origenGrupos(Sequences(currSequence).Groups.Length - 2)
         For i = 0 To Sequences(currSequence).Groups.Length - 2

@@ -34,8 +34,12 @@ Public Class ProgramTests
         prog(0).addRGBWChannel(rgbw)
         prog(0).addOutputChannel(out)
         prog.CloneSeq(1)
+        prog(0).addInputChannel(New cInputChannel(0, "I", {1, 2, 0}, {0, 300, 0}))
         Dim fresh As New cSequence(0)
         prog.CloneSeqToNewSeq(fresh, False)
+        ' Undo snapshots keep the inputs, with action arrays of their own.
+        Assert.Equal({1, 2, 0}, fresh.inChannels(0).Actions)
+        Assert.NotSame(prog(0).inChannels(0).Actions, fresh.inChannels(0).Actions)
         For Each copy In {prog(1), fresh}
             Assert.NotSame(pwm.Points(0), copy.pwmChannels(0).Points(0))
             Assert.NotSame(rgb.Points(0), copy.rgbChannels(0).Points(0))
