@@ -742,23 +742,23 @@ Public Class cSequence
         Return -1
     End Function
     ''' <summary>
-    ''' Uses the same flat index as getChannelType, over the stored arrays. Negative indexes are not
+    ''' Uses the same flat index as getChannelType, in the listed (grouped) order. Negative indexes are not
     ''' filtered here. Example: with 3 PWM channels, index 3 maps to RGB 0, because 3 - 4 + 1 = 0.
     ''' </summary>
     Public Function getChannelName(ByVal channel As Integer) As String
         If channel <= (mPWMs.Length - 2) Then
-            Return Me.mPWMs(channel).Name
+            Return Me.pwmChannels(channel).Name
         Else
             If channel <= (mPWMs.Length + mRGBs.Length - 3) Then
                 ' Subtracting Length and adding 1 removes the previous block's real count, since
                 ' the spare slot is not counted.
-                Return Me.mRGBs(channel - mPWMs.Length + 1).Name
+                Return Me.rgbChannels(channel - mPWMs.Length + 1).Name
             Else
                 If channel <= (mPWMs.Length + mRGBs.Length + mRGBWs.Length - 4) Then
-                    Return Me.mRGBWs(channel - mRGBs.Length - mPWMs.Length + 2).Name
+                    Return Me.rgbwChannels(channel - mRGBs.Length - mPWMs.Length + 2).Name
                 Else
                     If channel <= (mPWMs.Length + mRGBs.Length + mRGBWs.Length + mOuts.Length - 5) Then
-                        Return Me.mOuts(channel - mRGBs.Length - mRGBWs.Length - mPWMs.Length + 3).Name
+                        Return Me.outChannels(channel - mRGBs.Length - mRGBWs.Length - mPWMs.Length + 3).Name
                     Else
                         If channel <= (mPWMs.Length + mRGBs.Length + mRGBWs.Length + mOuts.Length + mInputs.Length - 6) Then
                             Return Me.mInputs(channel - mRGBs.Length - mRGBWs.Length - mPWMs.Length - mOuts.Length + 4).Name

@@ -58,6 +58,7 @@ Public Class SequenceTests
         Assert.Equal(0, seq.setChannelGroup("D", 0))
         Assert.Equal(-1, seq.setChannelGroup("O", 0))
         Assert.Equal({"A", "B", "D", "C", Nothing}, Array.ConvertAll(seq.pwmChannels, Function(c) c?.Name))
+        Assert.Equal("D", seq.getChannelName(2))
         Assert.Equal(-1, seq.outChannels(0).Group)
     End Sub
 
