@@ -241,9 +241,9 @@ Partial Public Class MainWindow
 
             ' DESAFORTUNADAMENTE NO SE PUEDE MODIFICAR EL MEDIO, POR LO QUE 
             ' PASO A BORRARLO Y AÑADIRLO A CONTINUACION
-            If (prog(prog.currSequence).videos.Length > 0) Then
+            If (prog(prog.currSequence).videos.Length > 1) Then
                 prog(prog.currSequence).removeVideo(0)
-            ElseIf (prog(prog.currSequence).audios.Length > 0) Then
+            ElseIf (prog(prog.currSequence).audios.Length > 1) Then
                 prog(prog.currSequence).removeAudio(0)
             End If
 
@@ -259,8 +259,10 @@ Partial Public Class MainWindow
                 LastAudio = aAudio
             End If
 
-            ' An empty alias falls back to the media name.
-            If (dlg4.txtAlias.Text = "") Then
+            ' An empty alias falls back to the media name; changeVideoAlias only renames a video.
+            If (dlg4.getIsVideoFile() = False) Then
+                prog(prog.currSequence).audios(0).Name = If(dlg4.txtAlias.Text = "", dlg4.txtName.Text, dlg4.txtAlias.Text)
+            ElseIf (dlg4.txtAlias.Text = "") Then
                 prog(prog.currSequence).changeVideoAlias(dlg4.txtName.Text)
             Else
                 prog(prog.currSequence).changeVideoAlias(dlg4.txtAlias.Text)
