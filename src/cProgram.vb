@@ -143,7 +143,7 @@ Public Class cProgram
     End Function
 
     ''' <summary>
-    ''' Appends copies of the current sequence's videos, channels, points and groups to sequence
+    ''' Appends copies of the current sequence's videos, audios, channels, points and groups to sequence
     ''' dest. What dest already holds is kept. Every channel and point is rebuilt with New, so the
     ''' two sequences share no channel or point objects.
     ''' </summary>
@@ -175,6 +175,9 @@ Public Class cProgram
         For i = 0 To Sequences(currSequence).videos.Length - 2
             vods(i) = New cVideo(Sequences(currSequence).videos(i).Name, Sequences(currSequence).videos(i).FileName, Sequences(currSequence).videos(i).StartTime)
             Sequences(dest).addVideo(vods(i))
+        Next
+        For i = 0 To Sequences(currSequence).audios.Length - 2
+            Sequences(dest).addAudio(New cAudio(Sequences(currSequence).audios(i).Name, Sequences(currSequence).audios(i).FileName, Sequences(currSequence).audios(i).StartTime))
         Next
         '        cPWMChannel copia de cPWMChannel o cPWMChannel copia de objeto pwmC porque esta dimensionado como cPWMChannel
         'PWM
