@@ -458,153 +458,14 @@ Partial Public Class TcpComunications
     ''' remainder), XOR of all bytes before it, one zero byte. Reply "#S_P_MM_OK".
     ''' </summary>
     Private Sub mSendMultimediaPacket(Packet() As Byte)
-        ThreadRunning = True
-        Static i As Byte = 0
-        Static sw As Object = 0
-        Dim CRC As Byte
-        Dim XOR_Result As Byte
-
-        While sw < 4
-            Select Case sw
-                Case 0
-                    If tcpClient.Connected Then
-                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_P_MM")
-                        ' Header, packet length (high, low), the packet, checksum, one zero byte.
-                        ReDim Preserve sendBytes(Packet.Length + 10)
-                        sendBytes(7) = CByte((Packet.Length And &HFF00) >> 8)
-                        sendBytes(8) = CByte(Packet.Length And &HFF)
-                        Packet.CopyTo(sendBytes, 9)
-                        XOR_Result = sendBytes(0)
-                        For iss = 1 To sendBytes.Length - 3
-                            CRC = XOR_Result Xor sendBytes(iss)
-                            XOR_Result = CRC
-                        Next
-                        sendBytes(sendBytes.Length - 2) = CRC
-                        Try
-                            networkStream.Write(sendBytes, 0, sendBytes.Length)
-                            sw = 1
-                        Catch ex As Exception
-                            Console.WriteLine(ex)
-                            sw = 3
-                        End Try
-                    Else
-                        sw = 3
-                    End If
-
-                Case 1
-                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
-                    Dim DTReceive As String
-                    Try
-                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
-                    Catch ex As Exception
-                        Console.WriteLine(ex)
-                        sw = 3
-                    End Try
-                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
-                    If DTReceive.Substring(0, 10).Equals("#S_P_MM_OK") Then
-                        sw = 2
-                    Else
-                        If i < 3 Then
-                            i += 1
-                            sw = 0
-                        Else
-                            i = 0
-                            sw = 3
-                        End If
-                    End If
-
-                Case 2
-                    ThreadSucces = True
-                    sw = 4
-
-                Case 3
-                    mIsConnected = False
-                    sw = 4
-                    Try
-                        networkStream.Close()
-                    Catch ex As Exception
-                        Console.WriteLine("networkstream already closed")
-                    End Try
-                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
-
-                Case 4
-            End Select
-
-        End While
-        sw = 0
-        i = 0
-        ThreadRunning = False
-
+        mSendUploadFrame(PacketFrame("*S_P_MM", Packet), "#S_P_MM_OK")
     End Sub
 
     ''' <summary>
     ''' Frame: "*S_E_MM" alone, after the last packet of a media file. Reply "#S_E_MM_OK".
     ''' </summary>
     Private Sub mSendMultimediaEnd()
-        ThreadRunning = True
-        Static i As Byte = 0
-        Static sw As Object = 0
-
-        While sw < 4
-            Select Case sw
-                Case 0
-                    If tcpClient.Connected Then
-                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_E_MM")
-                        Try
-                            networkStream.Write(sendBytes, 0, sendBytes.Length)
-                            sw = 1
-                        Catch ex As Exception
-                            Console.WriteLine(ex)
-                            sw = 3
-                        End Try
-                    Else
-                        sw = 3
-                    End If
-
-                Case 1
-                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
-                    Dim DTReceive As String
-                    Try
-                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
-                    Catch ex As Exception
-                        Console.WriteLine(ex)
-                        sw = 3
-                    End Try
-                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
-                    If DTReceive.Substring(0, 10).Equals("#S_E_MM_OK") Then
-                        sw = 2
-                    Else
-                        If i < 3 Then
-                            i += 1
-                            sw = 0
-                        Else
-                            i = 0
-                            sw = 3
-                        End If
-                    End If
-
-                Case 2
-                    ThreadSucces = True
-                    sw = 4
-
-                Case 3
-                    mIsConnected = False
-                    sw = 4
-                    Try
-                        networkStream.Close()
-                    Catch ex As Exception
-                        Console.WriteLine("networkstream already closed")
-                    End Try
-                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
-
-                Case 4
-            End Select
-
-        End While
-        sw = 0
-        i = 0
-        ThreadRunning = False
-
+        mSendUploadFrame(Encoding.ASCII.GetBytes("*S_E_MM"), "#S_E_MM_OK")
     End Sub
 
     ''' <summary>
@@ -612,168 +473,51 @@ Partial Public Class TcpComunications
     ''' mRequestSendMultimedia. Reply "#S_N_DB_OK".
     ''' </summary>
     Private Sub mRequestSendDataBase(FileName As String)
-        ThreadRunning = True
-        Static i As Byte = 0
-        Static sw As Object = 0
-        Dim CRC As Byte
-        Dim XOR_Result As Byte
-
-        While sw < 4
-            Select Case sw
-                Case 0
-                    If tcpClient.Connected Then
-                        Dim sendBytes As Byte() = Encoding.UTF8.GetBytes("*S_N_DB" + FileName + "*")
-                        ReDim Preserve sendBytes(sendBytes.Length + 1)
-                        XOR_Result = sendBytes(0)
-                        For iss = 1 To sendBytes.Length - 3
-                            CRC = XOR_Result Xor sendBytes(iss)
-                            XOR_Result = CRC
-                        Next
-                        sendBytes(sendBytes.Length - 2) = CRC
-                        Try
-                            networkStream.Write(sendBytes, 0, sendBytes.Length)
-                            sw = 1
-                        Catch ex As Exception
-                            Console.WriteLine(ex)
-                            sw = 3
-                        End Try
-                    Else
-                        sw = 3
-                    End If
-
-                Case 1
-                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
-                    Dim DTReceive As String
-                    Try
-                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
-                    Catch ex As Exception
-                        Console.WriteLine(ex)
-                        sw = 3
-                    End Try
-                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
-                    If DTReceive.Substring(0, 10).Equals("#S_N_DB_OK") Then
-                        sw = 2
-                    Else
-                        If i < 3 Then
-                            i += 1
-                            sw = 0
-                        Else
-                            i = 0
-                            sw = 3
-                        End If
-                    End If
-
-                Case 2
-                    ThreadSucces = True
-                    sw = 4
-
-                Case 3
-                    mIsConnected = False
-                    sw = 4
-                    Try
-                        networkStream.Close()
-                    Catch ex As Exception
-                        Console.WriteLine("networkstream already closed")
-                    End Try
-                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
-
-                Case 4
-            End Select
-
-        End While
-        sw = 0
-        i = 0
-        ThreadRunning = False
-
+        Dim sendBytes As Byte() = Encoding.UTF8.GetBytes("*S_N_DB" + FileName + "*")
+        ReDim Preserve sendBytes(sendBytes.Length + 1)
+        sendBytes(sendBytes.Length - 2) = XorOf(sendBytes, sendBytes.Length - 3)
+        mSendUploadFrame(sendBytes, "#S_N_DB_OK")
     End Sub
 
     ''' <summary>
-    ''' Same frame as mSendMultimediaPacket with the "*S_P_DB" header. Reply "#S_P_DB_OK".
+    ''' Frame: "*S_P_DB", laid out like the media packet. Reply "#S_P_DB_OK".
     ''' </summary>
     Private Sub mSendDataBasePacket(Packet() As Byte)
-        ThreadRunning = True
-        Static i As Byte = 0
-        Static sw As Object = 0
-        Dim CRC As Byte
-        Dim XOR_Result As Byte
-
-        While sw < 4
-            Select Case sw
-                Case 0
-                    If tcpClient.Connected Then
-                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_P_DB")
-                        ' Header, packet length (high, low), the packet, checksum, one zero byte.
-                        ReDim Preserve sendBytes(Packet.Length + 10)
-                        sendBytes(7) = CByte((Packet.Length And &HFF00) >> 8)
-                        sendBytes(8) = CByte(Packet.Length And &HFF)
-                        Packet.CopyTo(sendBytes, 9)
-                        XOR_Result = sendBytes(0)
-                        For iss = 1 To sendBytes.Length - 3
-                            CRC = XOR_Result Xor sendBytes(iss)
-                            XOR_Result = CRC
-                        Next
-                        sendBytes(sendBytes.Length - 2) = CRC
-                        Try
-                            networkStream.Write(sendBytes, 0, sendBytes.Length)
-                            sw = 1
-                        Catch ex As Exception
-                            Console.WriteLine(ex)
-                            sw = 3
-                        End Try
-                    Else
-                        sw = 3
-                    End If
-
-                Case 1
-                    Dim bytes(tcpClient.ReceiveBufferSize) As Byte
-                    Dim DTReceive As String
-                    Try
-                        networkStream.Read(bytes, 0, tcpClient.ReceiveBufferSize)
-                    Catch ex As Exception
-                        Console.WriteLine(ex)
-                        sw = 3
-                    End Try
-                    DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
-                    If DTReceive.Substring(0, 10).Equals("#S_P_DB_OK") Then
-                        sw = 2
-                    Else
-                        If i < 3 Then
-                            i += 1
-                            sw = 0
-                        Else
-                            i = 0
-                            sw = 3
-                        End If
-                    End If
-
-                Case 2
-                    ThreadSucces = True
-                    sw = 4
-
-                Case 3
-                    mIsConnected = False
-                    sw = 4
-                    Try
-                        networkStream.Close()
-                    Catch ex As Exception
-                        Console.WriteLine("networkstream already closed")
-                    End Try
-                    MessageBox.Show(lang.rm.GetString("msgBoxText12_1") & vbCrLf & lang.rm.GetString("msgBoxText12_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
-
-                Case 4
-            End Select
-
-        End While
-        sw = 0
-        i = 0
-        ThreadRunning = False
-
+        mSendUploadFrame(PacketFrame("*S_P_DB", Packet), "#S_P_DB_OK")
     End Sub
 
     ''' <summary>
     ''' Frame: "*S_E_DB" alone, after the last database packet. Reply "#S_E_DB_OK".
     ''' </summary>
     Private Sub mSendDataBaseEnd()
+        mSendUploadFrame(Encoding.ASCII.GetBytes("*S_E_DB"), "#S_E_DB_OK")
+    End Sub
+
+    ' Header, packet length (high, low), the packet, checksum, one zero byte.
+    Private Function PacketFrame(header As String, Packet() As Byte) As Byte()
+        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes(header)
+        ReDim Preserve sendBytes(Packet.Length + 10)
+        sendBytes(7) = CByte((Packet.Length And &HFF00) >> 8)
+        sendBytes(8) = CByte(Packet.Length And &HFF)
+        Packet.CopyTo(sendBytes, 9)
+        sendBytes(sendBytes.Length - 2) = XorOf(sendBytes, sendBytes.Length - 3)
+        Return sendBytes
+    End Function
+
+    ' XOR of bytes 0 to last.
+    Private Function XorOf(sendBytes As Byte(), last As Integer) As Byte
+        Dim XOR_Result As Byte = sendBytes(0)
+        For iss = 1 To last
+            XOR_Result = XOR_Result Xor sendBytes(iss)
+        Next
+        Return XOR_Result
+    End Function
+
+    ''' <summary>
+    ''' The exchange the upload workers share, as in mRequestSendMultimedia: write the frame, accept
+    ''' a reply that starts with ack, send at most 4 times, then close the stream and tell the user.
+    ''' </summary>
+    Private Sub mSendUploadFrame(sendBytes As Byte(), ack As String)
         ThreadRunning = True
         Static i As Byte = 0
         Static sw As Object = 0
@@ -782,7 +526,6 @@ Partial Public Class TcpComunications
             Select Case sw
                 Case 0
                     If tcpClient.Connected Then
-                        Dim sendBytes As Byte() = Encoding.ASCII.GetBytes("*S_E_DB")
                         Try
                             networkStream.Write(sendBytes, 0, sendBytes.Length)
                             sw = 1
@@ -804,7 +547,7 @@ Partial Public Class TcpComunications
                         sw = 3
                     End Try
                     DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
-                    If DTReceive.Substring(0, 10).Equals("#S_E_DB_OK") Then
+                    If DTReceive.Substring(0, ack.Length).Equals(ack) Then
                         sw = 2
                     Else
                         If i < 3 Then
