@@ -39,7 +39,11 @@ Public Class cVideo
             ' The format strings keep ffprobe's leading space and any profile text in parentheses,
             ' so these are substring tests, not exact matches.
             If mVideoFormat.Contains("h264") Or mVideoFormat.Contains("mp4") Or mVideoFormat.Contains("mpeg4") Then
-                If mAudioStreams = 0 OrElse (mAudioFormat.Contains("mp3") Or mAudioFormat.Contains("mp4a")) Then
+                Dim audioSupported As Boolean = True
+                If mAudioStreams > 0 Then
+                    audioSupported = mAudioFormat.Contains("mp3") Or mAudioFormat.Contains("mp4a")
+                End If
+                If audioSupported Then
                     If mVideoStreams = 1 Then
 
                         If (mAudioStreams <= 1) Then

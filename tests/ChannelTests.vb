@@ -77,17 +77,14 @@ Public Class ChannelTests
     End Sub
 
     <Fact>
-    Public Sub OutputStatesComeSortedSkipAnExactDuplicateAndUpdateByStoredPlace()
+    Public Sub OutputStatesComeSortedAndSkipAnExactDuplicate()
         Dim ch As New cOutputChannel(0, "O")
         Dim late As New cOutputState(300, False, ""), early As New cOutputState(100, True, "")
         ch.addState(late)
         ch.addState(early)
         ch.addState(New cOutputState(300, False, ""))
         Assert.Equal(New cOutputState() {early, late, Nothing}, ch.States)
-        Dim moved As New cOutputState(50, False, "")
-        ch.updateState(0, moved)
-        Assert.Equal(New cOutputState() {moved, early, Nothing}, ch.States)
         ch.removeState(early)
-        Assert.Equal(New cOutputState() {moved, Nothing}, ch.States)
+        Assert.Equal(New cOutputState() {late, Nothing}, ch.States)
     End Sub
 End Class

@@ -1,5 +1,5 @@
 Public Class TimeStringTests
-    ' Runs the check under es-ES, the culture whose decimal comma once broke the tenths field.
+    ' Runs the check under es-ES, whose decimal separator is a comma, as the program's users have.
     Private Shared Sub InSpanish(check As Action)
         Dim saved = CultureInfo.CurrentCulture, savedUI = CultureInfo.CurrentUICulture
         CultureInfo.CurrentCulture = New CultureInfo("es-ES")

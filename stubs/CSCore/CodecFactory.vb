@@ -1,6 +1,6 @@
 ' Stands in for CSCore.Codecs.CodecFactory: opens a media file as an IWaveSource. Decoding is handed
-' on to NAudio: WaveFileReader for .wav, AiffFileReader for .aif/.aiff, and Media Foundation
-' (MediaFoundationReader, Windows only) for mp3, mp4 and everything else.
+' on to NAudio: WaveFileReader for .wav, and Media Foundation (MediaFoundationReader, Windows only)
+' for mp3, mp4 and everything else.
 
 Namespace CSCore.Codecs
 
@@ -19,14 +19,10 @@ Namespace CSCore.Codecs
 
         ''' <summary>Opens fileName with a decoder picked by its extension.</summary>
         Public Function GetCodec(fileName As String) As IWaveSource
-            If fileName Is Nothing Then Throw New ArgumentNullException(NameOf(fileName))
-            If Not File.Exists(fileName) Then Throw New FileNotFoundException("Audio file not found.", fileName)
             Dim reader As WaveStream
             Select Case Path.GetExtension(fileName).ToLowerInvariant()
                 Case ".wav", ".wave"
                     reader = New WaveFileReader(fileName)
-                Case ".aif", ".aiff", ".aifc"
-                    reader = New AiffFileReader(fileName)
                 Case Else
                     reader = New MediaFoundationReader(fileName)
             End Select
@@ -35,9 +31,9 @@ Namespace CSCore.Codecs
 
     End Class
 
-    ''' <summary>IWaveSource over an NAudio WaveStream; disposing it closes the file.</summary>
+    ''' <summary>IWaveSource over an NAudio WaveStream.</summary>
     Friend NotInheritable Class NAudioWaveSource
-        Implements IWaveSource, IDisposable
+        Implements IWaveSource
 
         Private ReadOnly mReader As WaveStream
 
@@ -46,7 +42,7 @@ Namespace CSCore.Codecs
         End Sub
 
         Public Sub SetPosition(position As TimeSpan) Implements IWaveSource.SetPosition
-            Dim target As Long = GetBytes(If(position < TimeSpan.Zero, TimeSpan.Zero, position))
+            Dim target As Long = GetBytes(position)
             Dim length As Long = mReader.Length
             If length > 0 AndAlso target > length Then target = length - length Mod BlockAlign()
             mReader.Position = target
@@ -72,10 +68,6 @@ Namespace CSCore.Codecs
         Private Function BlockAlign() As Integer
             Return Math.Max(1, CInt(mReader.WaveFormat.BlockAlign))
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            mReader.Dispose()
-        End Sub
 
     End Class
 
