@@ -392,6 +392,8 @@ Partial Public Class MainWindow
                                                      EstadoConexion.Foreground = Brushes.Black
                                                  End Sub))
                 Else
+                    ' Not connected and not connecting: the local player is free again.
+                    WaitAfterPlayerAction = False
                     Dispatcher.Invoke(New Action(Sub() Actualizar.Visibility = Windows.Visibility.Hidden))
 
                     Dispatcher.Invoke(New Action(Sub()

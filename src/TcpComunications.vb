@@ -133,8 +133,9 @@ Partial Public Class TcpComunications
         If (ThreadRunning = False And Not Uploading) Then
             ' Unlike the other commands, this returns at once without waiting for the ping to
             ' finish.
-            ComunicationsThread = New Thread(Sub() mSendPing())
-            ComunicationsThread.Start()
+            ' The ping's thread is not stored in ComunicationsThread, which a command waits on.
+            Dim pingThread As New Thread(Sub() mSendPing())
+            pingThread.Start()
         End If
 
     End Sub
@@ -173,25 +174,25 @@ Partial Public Class TcpComunications
 
         ' The last element of each channel array is never sent, because every loop here stops at
         ' Length - 2.
-        For i = 0 To (prog(0).pwmChannels.Length - 2)
+        For i = 0 To (prog(prog.currSequence).pwmChannels.Length - 2)
             ' Each channel has its own Try, so one failing read or send skips only that channel
             ' and the loop goes on.
             Try
 
 
                 'Ej 257- 508 - dmx
-                If (prog(0).pwmChannels(i).IsDMX) Then
+                If (prog(prog.currSequence).pwmChannels(i).IsDMX) Then
                     ' A DMX channel number is offset by 256, so channel 257 goes out as 1 and 508
                     ' as 252.
-                    channel = prog(0).pwmChannels(i).Channel - 256
+                    channel = prog(prog.currSequence).pwmChannels(i).Channel - 256
                     ' CByte throws on values above 255; the Catch then skips only this channel.
-                    mSendColorDMX_NC(channel, CByte(prog(0).pwmChannels(i).getValueAtTenth(Tenth)))
+                    mSendColorDMX_NC(channel, CByte(prog(prog.currSequence).pwmChannels(i).getValueAtTenth(Tenth)))
                 Else
-                    channel = prog(0).pwmChannels(i).Channel
-                    Console.WriteLine("Valor: " & (prog(0).pwmChannels(i).getValueAtTenth(Tenth) * 10).ToString)
+                    channel = prog(prog.currSequence).pwmChannels(i).Channel
+                    Console.WriteLine("Valor: " & (prog(prog.currSequence).pwmChannels(i).getValueAtTenth(Tenth) * 10).ToString)
 
                     ' Dimmer values go out ten times larger: a value of 50 is sent as 500.
-                    mSendColorHDLR_NC(channel, (prog(0).pwmChannels(i).getValueAtTenth(Tenth) * 10))
+                    mSendColorHDLR_NC(channel, (prog(prog.currSequence).pwmChannels(i).getValueAtTenth(Tenth) * 10))
                 End If
 
             Catch
@@ -199,41 +200,41 @@ Partial Public Class TcpComunications
             End Try
         Next
 
-        For i = 0 To (prog(0).rgbChannels.Length - 2)
+        For i = 0 To (prog(prog.currSequence).rgbChannels.Length - 2)
             Try
 
-                channel = prog(0).rgbChannels(i).Channel
-                Console.WriteLine("0 -> " & prog(0).rgbChannels(i).getValueAtTenth(Tenth)(0).ToString)
-                Console.WriteLine("1 -> " & prog(0).rgbChannels(i).getValueAtTenth(Tenth)(1).ToString)
-                Console.WriteLine("2 -> " & prog(0).rgbChannels(i).getValueAtTenth(Tenth)(2).ToString)
-                mSendColorRGB_NC(channel, (prog(0).rgbChannels(i).getValueAtTenth(Tenth)(0)), (prog(0).rgbChannels(i).getValueAtTenth(Tenth)(1)), (prog(0).rgbChannels(i).getValueAtTenth(Tenth)(2)))
+                channel = prog(prog.currSequence).rgbChannels(i).Channel
+                Console.WriteLine("0 -> " & prog(prog.currSequence).rgbChannels(i).getValueAtTenth(Tenth)(0).ToString)
+                Console.WriteLine("1 -> " & prog(prog.currSequence).rgbChannels(i).getValueAtTenth(Tenth)(1).ToString)
+                Console.WriteLine("2 -> " & prog(prog.currSequence).rgbChannels(i).getValueAtTenth(Tenth)(2).ToString)
+                mSendColorRGB_NC(channel, (prog(prog.currSequence).rgbChannels(i).getValueAtTenth(Tenth)(0)), (prog(prog.currSequence).rgbChannels(i).getValueAtTenth(Tenth)(1)), (prog(prog.currSequence).rgbChannels(i).getValueAtTenth(Tenth)(2)))
             Catch
 
             End Try
         Next
 
-        For i = 0 To (prog(0).rgbwChannels.Length - 2)
+        For i = 0 To (prog(prog.currSequence).rgbwChannels.Length - 2)
             Try
 
-                channel = prog(0).rgbwChannels(i).Channel
+                channel = prog(prog.currSequence).rgbwChannels(i).Channel
                 ' Only the fourth (white) component is scaled by ten; the three colour components
                 ' go out unchanged.
-                mSendColorRGBW_NC(channel, prog(0).rgbwChannels(i).getValueAtTenth(Tenth)(0), prog(0).rgbwChannels(i).getValueAtTenth(Tenth)(1), prog(0).rgbwChannels(i).getValueAtTenth(Tenth)(2), (prog(0).rgbwChannels(i).getValueAtTenth(Tenth)(3) * 10))
+                mSendColorRGBW_NC(channel, prog(prog.currSequence).rgbwChannels(i).getValueAtTenth(Tenth)(0), prog(prog.currSequence).rgbwChannels(i).getValueAtTenth(Tenth)(1), prog(prog.currSequence).rgbwChannels(i).getValueAtTenth(Tenth)(2), (prog(prog.currSequence).rgbwChannels(i).getValueAtTenth(Tenth)(3) * 10))
             Catch
 
             End Try
         Next
 
-        For i = 0 To (prog(0).outChannels.Length - 2)
+        For i = 0 To (prog(prog.currSequence).outChannels.Length - 2)
             Try
 
-                channel = prog(0).outChannels(i).Channel
+                channel = prog(prog.currSequence).outChannels(i).Channel
                 ' With out >= 0, that one output gets outVal instead of its programmed value; the
                 ' default -1 means no override.
                 If (out >= 0 And channel = out) Then
                     mSendColorDMX_NC(channel, outVal)
                 Else
-                    mSendColorDMX_NC(channel, (prog(0).outChannels(i).getValueAtTenth(Tenth)))
+                    mSendColorDMX_NC(channel, (prog(prog.currSequence).outChannels(i).getValueAtTenth(Tenth)))
 
                 End If
 
