@@ -970,8 +970,9 @@ Public Class cSequence
     ''' <summary>
     ''' A group holds only one channel type. The scans below find the type already used by the
     ''' group; if several types match, the last scan that matches wins. The result is -1 if the
-    ''' named channel is of another type. It is 0 if the group is set, or if no channel has that
-    ''' name. Only the first channel with the name is changed.
+    ''' named channel is of another type; leaving a group (-1) is never refused. It is 0 if the
+    ''' group is set, or if no channel has that name. Only the first channel with the name is
+    ''' changed.
     ''' </summary>
     Public Function setChannelGroup(ByVal channelName As String, ByVal channelGroup As Integer) As Integer
         Dim index As Integer
@@ -988,6 +989,8 @@ Public Class cSequence
         For index = 0 To Me.outChannels.Length - 2
             If Me.outChannels(index).Group = channelGroup Then channelType = 3
         Next
+        ' The one-type rule is for joining a group: leaving one (-1) is always allowed.
+        If channelGroup = -1 Then channelType = -1
         'Find the channel to change group and do it
         For index = 0 To Me.pwmChannels.Length - 2
             If Me.pwmChannels(index).Name = channelName Then

@@ -47,7 +47,7 @@ Public Class SequenceTests
     End Sub
 
     <Fact>
-    Public Sub GroupMembersAreListedBehindTheFirstAndAGroupHoldsOneType()
+    Public Sub GroupMembersAreListedBehindTheFirstAndAGroupHoldsOneTypeThatAnyMemberCanLeave()
         Dim seq As New cSequence(0)
         For Each name In {"A", "B", "C", "D"}
             seq.addPWMChannel(New cPWMChannel(Asc(name), name, False))
@@ -60,6 +60,9 @@ Public Class SequenceTests
         Assert.Equal({"A", "B", "D", "C", Nothing}, Array.ConvertAll(seq.pwmChannels, Function(c) c?.Name))
         Assert.Equal("D", seq.getChannelName(2))
         Assert.Equal(-1, seq.outChannels(0).Group)
+        ' Leaving a group is allowed while ungrouped channels of another type exist.
+        Assert.Equal(0, seq.setChannelGroup("D", -1))
+        Assert.Equal({-1, 0, -1, -1}, Array.ConvertAll(seq.pwmChannels, Function(c) If(c Is Nothing, -2, c.Group)).Take(4))
     End Sub
 
     <Fact>
