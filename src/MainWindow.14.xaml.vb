@@ -175,9 +175,9 @@ Partial Public Class MainWindow
         ' Only left Ctrl is tracked, so right Ctrl never sets ctrlKeyIsDown.
         If System.Windows.Input.Key.LeftCtrl = e.Key Then    'Control Left
             ctrlKeyIsDown = True
-        ElseIf System.Windows.Input.Key.Z = e.Key Then
+        ElseIf System.Windows.Input.Key.Z = e.Key And ctrlKeyIsDown Then
             undoCmd()
-        ElseIf System.Windows.Input.Key.Y = e.Key Then
+        ElseIf System.Windows.Input.Key.Y = e.Key And ctrlKeyIsDown Then
             redoCmd()
         End If
     End Sub
