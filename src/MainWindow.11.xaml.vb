@@ -393,7 +393,7 @@ Partial Public Class MainWindow
                             Dim sourceStream As New IO.FileStream(path1, IO.FileMode.Open, System.IO.FileAccess.Read)
                             Dim destStream As New IO.FileStream(path3, IO.FileMode.Create)
 
-                            Dim length As Long = sourceStream.Length - 1
+                            Dim length As Long = sourceStream.Length
                             ' buffer(102400) holds 102401 bytes. Each read uses 102400 of them.
                             Dim buffer(102400) As Byte
                             Dim bytesRead As Integer
@@ -456,7 +456,7 @@ Partial Public Class MainWindow
                             Dim sourceStream As New IO.FileStream(path1, IO.FileMode.Open, System.IO.FileAccess.Read)
                             Dim destStream As New IO.FileStream(path3, IO.FileMode.Create)
 
-                            Dim length As Long = sourceStream.Length - 1
+                            Dim length As Long = sourceStream.Length
                             Dim buffer(102400) As Byte
                             Dim bytesRead As Integer
 
