@@ -455,6 +455,7 @@ Partial Public Class MainWindow
             prog.resetSequence(prog.currSequence)
             prog.currChannel = -1
             SaveChangesInUndoChangesArray()
+            ProgramChanged = True
             refreshChannel()
             refreshChannelList()
         End If

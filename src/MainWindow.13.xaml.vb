@@ -642,7 +642,7 @@ Partial Public Class MainWindow
     Private Sub cmdMediaEnd_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdMediaEnd.Click
         If Reproduciendo = False Then
             ' Moves to the end of the timeline, but only while stopped.
-            sliderTime.Value = ValorMaxSlider
+            sliderTime.Value = sliderTime.Maximum
         End If
     End Sub
 
@@ -691,9 +691,9 @@ Partial Public Class MainWindow
             CurrentUndo += 1
             btnDeshacer.IsEnabled = True
 
-            If SavedUndoCount <= MAX_UNDO And SavedUndoCount <= CurrentUndo Then
-                SavedUndoCount += 1
-            End If
+            ' A new snapshot ends the redo steps that lay past it.
+            SavedUndoCount = CurrentUndo + 1
+            btnRehacer.IsEnabled = False
         End If
     End Sub
 
@@ -719,11 +719,15 @@ Partial Public Class MainWindow
             If CurrentUndo > 0 Then
                 ' The snapshot goes back into the day it was taken from, which becomes the current day.
                 prog.currSequence = UndoSeq(CurrentUndo - 1)
+                ProgramChanged = True
 
                 ' SecuenceHaveMedia 1 means video and 2 means audio. When both sides have media,
                 ' the current track is first copied into the snapshot, so undoing an edit keeps
                 ' the media that is loaded now.
                 If prog.sequences(prog.currSequence).SecuenceHaveMedia > 0 And CopyOfprog(CurrentUndo - 1).sequences(0).SecuenceHaveMedia > 0 Then
+                    ' The snapshot gets only the track loaded now, so restoring it again adds no second one.
+                    CopyOfprog(CurrentUndo - 1).sequences(0).videos = New cVideo(0) {}
+                    CopyOfprog(CurrentUndo - 1).sequences(0).audios = New cAudio(0) {}
 
                     Try
                         If prog.sequences(prog.currSequence).SecuenceHaveMedia = 1 Then

@@ -268,6 +268,7 @@ Partial Public Class MainWindow
                 prog(prog.currSequence).changeVideoAlias(dlg4.txtAlias.Text)
             End If
 
+            ProgramChanged = True
             refreshChannelList()
 
         ElseIf (dlg4.DialogResult = True) Then

@@ -18,9 +18,13 @@ Partial Public Class MainWindow
             IsUndoRedo = True   'Controla si es una acción del proceso de deshacer o rehacer     
             If CurrentUndo < (SavedUndoCount - 1) Then
                 prog.currSequence = UndoSeq(CurrentUndo + 1)
+                ProgramChanged = True
                 ' This is the same logic as redoCmd, so a change to one has to be made in the
                 ' other.
                 If ((prog(prog.currSequence).SecuenceHaveMedia > 0) And (CopyOfprog(CurrentUndo + 1)(0).SecuenceHaveMedia > 0)) Then
+                    ' The snapshot gets only the track loaded now, so restoring it again adds no second one.
+                    CopyOfprog(CurrentUndo + 1)(0).videos = New cVideo(0) {}
+                    CopyOfprog(CurrentUndo + 1)(0).audios = New cAudio(0) {}
                     'Si tienen el mismo video o audio se salva el audio o el video solamente
                     If prog(prog.currSequence).SecuenceHaveMedia = 1 Then
                         'Guardar el video
@@ -158,8 +162,12 @@ Partial Public Class MainWindow
             ' is enabled.
             If CurrentUndo > 0 Then
                 prog.currSequence = UndoSeq(CurrentUndo - 1)
+                ProgramChanged = True
                 'Si en ambos casos tienen el mismo audio no se hace nada pero en el caso de que el próximo paso
                 If ((prog(prog.currSequence).SecuenceHaveMedia > 0) And (CopyOfprog(CurrentUndo - 1)(0).SecuenceHaveMedia > 0)) Then
+                    ' The snapshot gets only the track loaded now, so restoring it again adds no second one.
+                    CopyOfprog(CurrentUndo - 1)(0).videos = New cVideo(0) {}
+                    CopyOfprog(CurrentUndo - 1)(0).audios = New cAudio(0) {}
                     ' Any exception while copying the media is swallowed, so the restore below
                     ' still runs.
                     Try
@@ -226,11 +234,15 @@ Partial Public Class MainWindow
             ' below SavedUndoCount - 1.
             If CurrentUndo < (SavedUndoCount - 1) Then
                 prog.currSequence = UndoSeq(CurrentUndo + 1)
+                ProgramChanged = True
                 ' When both the current sequence and the next snapshot have media, the current
                 ' media is added to the snapshot before restoring, so the restored sequence keeps
                 ' it. SecuenceHaveMedia 1 means video; any other non-zero value is taken as audio
                 ' here.
                 If ((prog(prog.currSequence).SecuenceHaveMedia > 0) And (CopyOfprog(CurrentUndo + 1)(0).SecuenceHaveMedia > 0)) Then
+                    ' The snapshot gets only the track loaded now, so restoring it again adds no second one.
+                    CopyOfprog(CurrentUndo + 1)(0).videos = New cVideo(0) {}
+                    CopyOfprog(CurrentUndo + 1)(0).audios = New cAudio(0) {}
                     'Si tienen el mismo audio se salva el audio solamente
                     If prog(prog.currSequence).SecuenceHaveMedia = 1 Then
                         'Guardar el video
