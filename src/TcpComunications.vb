@@ -186,7 +186,7 @@ Partial Public Class TcpComunications
                     ' as 252.
                     channel = prog(prog.currSequence).pwmChannels(i).Channel - 256
                     ' CByte throws on values above 255; the Catch then skips only this channel.
-                    mSendColorDMX_NC(channel, CByte(prog(prog.currSequence).pwmChannels(i).getValueAtTenth(Tenth)))
+                    mSendColorDMX_NC(channel, CByte(prog(prog.currSequence).pwmChannels(i).getValueAtTenth(Tenth) * 10 / 3.9215))
                 Else
                     channel = prog(prog.currSequence).pwmChannels(i).Channel
                     Console.WriteLine("Valor: " & (prog(prog.currSequence).pwmChannels(i).getValueAtTenth(Tenth) * 10).ToString)
