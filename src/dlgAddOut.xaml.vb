@@ -33,7 +33,7 @@ Partial Public Class dlgAddOut
         InitializeComponent()
     End Sub
     Public Sub setChannels(ByVal channels() As Integer)
-        For i As Integer = 0 To channels.Length - 2
+        For i As Integer = 0 To channels.Length - 1
             ' The list shows one-based numbers.
             lstChannels.Items.Add(channels(i) + 1)
         Next
