@@ -102,6 +102,7 @@ Public Class dlgInputChannels
             Return mActions
         End Get
         Set(ByVal value() As Integer)
+            If comboChannel.SelectedIndex = -1 Then Return
             comboAction0.SelectedIndex = mProg(mProg.currSequence).inChannels(comboChannel.SelectedIndex). _
                                                                                                     Actions(0)
             comboAction1.SelectedIndex = mProg(mProg.currSequence).inChannels(comboChannel.SelectedIndex). _
@@ -128,7 +129,7 @@ Public Class dlgInputChannels
     End Property
 
     Private Sub comboChannel_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles comboChannel.SelectionChanged
-        If Not mInitialized Then Return
+        If Not mInitialized Or comboChannel.SelectedIndex = -1 Then Return
 
         ' Setting the action indexes below raises their handlers, which update mActions and which
         ' lists offer "desde".
@@ -234,11 +235,13 @@ Public Class dlgInputChannels
     End Sub
 
     Private Sub comboAction0_Loaded(sender As Object, e As RoutedEventArgs) Handles comboAction0.Loaded
+        If comboChannel.SelectedIndex = -1 Then Return
         comboAction0.SelectedIndex = mProg(mProg.currSequence).inChannels(comboChannel.SelectedIndex). _
                                                                                                     Actions(0)
     End Sub
 
     Private Sub comboAction1_Loaded(sender As Object, e As RoutedEventArgs) Handles comboAction1.Loaded
+        If comboChannel.SelectedIndex = -1 Then Return
         comboAction1.SelectedIndex = mProg(mProg.currSequence).inChannels(comboChannel.SelectedIndex). _
                                                                                                     Actions(1)
     End Sub
