@@ -162,11 +162,11 @@ Public Class dlgAddMedia
 
 
     ''' <summary>
-    ''' The flags are only ever set, never cleared. The extension comparison is case-sensitive, and
+    ''' The flags are only ever set, never cleared. The extension is compared in lower case, and
     ''' .wav counts as audio even though the file filter offers only mp4 and mp3.
     ''' </summary>
     Public Sub IsMediaType()
-        Dim extension As String = System.IO.Path.GetExtension(mFilename)
+        Dim extension As String = System.IO.Path.GetExtension(mFilename).ToLower()
         If (extension.Equals(".mp3") Or extension.Equals(".wav")) Then
             IsAudioFile = True
         End If
