@@ -63,12 +63,8 @@ Partial Public Class dlgConfigWIFI
                 Me.DialogResult = True
                 Me.Close()
             Else
-                If TextPASSWORD.Text.Length <= 7 Then
-                    MessageBox.Show(lang.rm.GetString("msgBoxText8_1") & vbNewLine & lang.rm.GetString("msgBoxText8_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                End If
-                If lstChannels.SelectedIndex = -1 Then
-                    MessageBox.Show(lang.rm.GetString("msgBoxText9_1") & vbNewLine & lang.rm.GetString("msgBoxText9_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                End If
+                ' The key and network were checked above, so this branch means the link is down.
+                MessageBox.Show(lang.rm.GetString("msgBoxText9_1") & vbNewLine & lang.rm.GetString("msgBoxText9_2"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End If
         Else
             MessageBox.Show(lang.rm.GetString("msgBoxText10"), lang.rm.GetString("msgBoxTitle1"), MessageBoxButton.OK, MessageBoxImage.Exclamation)
