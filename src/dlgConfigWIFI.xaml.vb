@@ -93,6 +93,7 @@ Partial Public Class dlgConfigWIFI
         Dim TXTFROMBAT As String = processone.StandardOutput.ReadToEnd
         Console.WriteLine(TXTFROMBAT)
         processone.WaitForExit()
+        processone.Dispose()
         While TXTFROMBAT.Length > 20
             ' Each pass takes the text after the colon of the next SSID line, up to its line
             ' break. Example: ": Casa" plus newline gives j = 6 and the name "Casa".
