@@ -22,7 +22,7 @@ Partial Public Class dlgAddOut
             Return lstChannels.SelectedValue - 1
         End Get
         Set(ByVal value As Integer)
-            lstChannels.SelectedValue = value
+            lstChannels.SelectedValue = value + 1
         End Set
     End Property
     Private Sub cmdAdd_Click() Handles cmdAdd.Click

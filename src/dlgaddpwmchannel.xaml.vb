@@ -28,7 +28,7 @@ Partial Public Class dlgAddPWMChannel
             Return CInt(Me.lstChannels.SelectedValue - 1)
         End Get
         Set(ByVal value As Integer)
-            Me.lstChannels.SelectedValue = value
+            Me.lstChannels.SelectedValue = value + 1
         End Set
     End Property
 
