@@ -36,7 +36,7 @@ Public Class dlgPrefs
     End Property
     Property Hour() As String
         Get
-            Return TimePickerDelayCiclic.Value.Value.ToLongTimeString
+            Return TimePickerDelayCiclic.Value.Value.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
         End Get
         Set(ByVal value As String)
             TimePickerDelayCiclic.Value = CType(value.Substring(0, 8), Date)
