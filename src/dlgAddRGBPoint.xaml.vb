@@ -185,7 +185,7 @@ Public Class dlgAddRGBPoint
     Private Sub mUpdateColor()
         Do While (ThreadRunning)
             Me.Dispatcher.Invoke(Sub()
-                                     If (mComms.ConnectionState) Then
+                                     If (mComms.ConnectionState And IsWindowLoaded) Then
                                          ' When checked, colors are sent without confirmation.
                                          If checkBox.IsChecked Then 'True NO APLICA CONFIRMACION
                                              mComms.SendColorRGB_NC(mChannel, Convert.ToByte(ColorPicker.SelectedColor.Value.R), Convert.ToByte(ColorPicker.SelectedColor.Value.G), Convert.ToByte(ColorPicker.SelectedColor.Value.B))
@@ -316,6 +316,8 @@ Public Class dlgAddRGBPoint
 
     Private Sub Window_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs)
         ThreadRunning = False
+        ' A send the worker has already queued is then skipped, so it cannot follow the clear.
+        IsWindowLoaded = False
         ' The controller output is cleared on every close, whatever the dialog result.
         If (mComms.ConnectionState) Then
             mComms.SendClear()

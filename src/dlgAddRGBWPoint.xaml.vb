@@ -393,7 +393,7 @@ Public Class dlgAddRGBWPoint
     Private Sub mUpdateColor()
         While ThreadRunning = True
             Me.Dispatcher.Invoke(New Action(Sub()
-                                                If mComms.ConnectionState = True Then
+                                                If mComms.ConnectionState = True And IsWindowLoaded = True Then
                                                     If checkBox.IsChecked = True Then
                                                         mComms.SendColorRGBW_NC(mChannel, ColorPicker.SelectedColor.Value.R, ColorPicker.SelectedColor.Value.G, ColorPicker.SelectedColor.Value.B, Math.Round(sliderCalibracionBlanco.Value))
                                                     Else
@@ -410,6 +410,8 @@ Public Class dlgAddRGBWPoint
         ' Closing runs for OK, Cancel and Delete alike. The worker stops, and SendClear is sent on
         ' every path whenever the controller is connected.
         ThreadRunning = False
+        ' A send the worker has already queued is then skipped, so it cannot follow the clear.
+        IsWindowLoaded = False
         If mComms.ConnectionState = True Then
             mComms.SendClear()
         End If

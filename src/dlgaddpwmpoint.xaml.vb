@@ -135,7 +135,7 @@ Public Class dlgAddPWMPoint
     Private Sub mUpdateColor()
         While ThreadRunning
             Me.Dispatcher.Invoke(Sub()
-                                     If mComms.ConnectionState Then
+                                     If mComms.ConnectionState And IsWindowLoaded Then
                                          If checkBox.IsChecked Then
                                              If mIsHDLRChannelType Then
                                                  mComms.SendColorHDLR_NC(mChannel, sliderCalibracionBlanco.Value)
@@ -262,6 +262,8 @@ Public Class dlgAddPWMPoint
     ''' </summary>
     Private Sub Window_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
         ThreadRunning = False
+        ' A send the worker has already queued is then skipped, so it cannot follow the clear.
+        IsWindowLoaded = False
         If mComms.ConnectionState Then
             mComms.SendClear()
         End If
