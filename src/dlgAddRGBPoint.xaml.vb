@@ -359,9 +359,9 @@ Public Class dlgAddRGBPoint
         If (sendClear) Then ' No need to send test commands on dialog open
             If (checkBox.IsChecked And mComms.ConnectionState) Then
                 ' When checked, sends every current color of the program at this dialog's time, in
-                ' tenths. Otherwise sends only this channel's color, with confirmation.
+                ' tenths. Otherwise, while connected, sends only this channel's color, with confirmation.
                 mComms.SendAllCurrentColors(mProg, mFuncs.str2Tenths(Me.Hour), -1, -1)
-            Else
+            ElseIf (mComms.ConnectionState) Then
                 mComms.SendColorRGB(mChannel, Convert.ToByte(ColorPicker.SelectedColor.Value.R), Convert.ToByte(ColorPicker.SelectedColor.Value.G), Convert.ToByte(ColorPicker.SelectedColor.Value.B))
             End If
         End If

@@ -432,7 +432,7 @@ Public Class dlgAddRGBWPoint
                 ' Sends the colours of every output in the program at this point's time, converted
                 ' to tenths.
                 mComms.SendAllCurrentColors(mProg, mFuncs.str2Tenths(Hour), -1, -1)
-            Else
+            ElseIf mComms.ConnectionState = True Then
                 mComms.SendColorRGBW(mChannel, ColorPicker.SelectedColor.Value.R, ColorPicker.SelectedColor.Value.G, ColorPicker.SelectedColor.Value.B, Math.Round(sliderCalibracionBlanco.Value))
             End If
         End If

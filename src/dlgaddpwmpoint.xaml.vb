@@ -341,9 +341,9 @@ Public Class dlgAddPWMPoint
         If sendClear Then
             If mComms.ConnectionState And checkBox.IsChecked Then
                 ' When checked, it sends every output of the program as it stands at this point's
-                ' time; otherwise it sends only this channel.
+                ' time; otherwise, while connected, it sends only this channel.
                 mComms.SendAllCurrentColors(mProg, str2Tenths(Hour), -1, -1)
-            Else
+            ElseIf mComms.ConnectionState Then
                 If mIsHDLRChannelType Then
                     mComms.SendColorHDLR(mChannel, sliderCalibracionBlanco.Value)
                 Else
