@@ -28,7 +28,7 @@ Partial Public Class MainWindow
         Dim ch As Integer = 0
         ' Rows start 35 px below the canvas top and are mChannelHeight tall each, so a row index
         ' is derived from the press height.
-        newChValue = Math.Floor(e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight
+        newChValue = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
 
         If (newChValue < 0) Then
             newChValue = -1
@@ -40,7 +40,7 @@ Partial Public Class MainWindow
                 ' here. StylusButtonUp handles that strip.
                 If Math.Floor(e.GetPosition(canvasChannelList).Y) < 28 And (prog(prog.currSequence).videos.Length = 2 Or prog(prog.currSequence).audios.Length = 2) Then
                 Else
-                    newChValue = Math.Floor(e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight
+                    newChValue = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
 
                     If (newChValue < 0) Then
                         newChValue = 0
@@ -128,7 +128,7 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        newChValue = Math.Floor(e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight
+        newChValue = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
 
         ' A press outside the rows sets only the local value, so currChannel and the caption keep
         ' their earlier state.
