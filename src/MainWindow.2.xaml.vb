@@ -450,13 +450,13 @@ Partial Public Class MainWindow
                     End If
                 Next
             End If
+            refreshChannelList()
+            refreshChannel()
+            ' The position is pushed to the controller live only for sequences without media, and
+            ' never while playing or right after a player action. Other sequences send it on mouse
+            ' release instead.
+            If Comunication.ConnectionState And Not Reproduciendo And Not WaitAfterPlayerAction And prog(prog.currSequence).audios.Length = 1 And prog(prog.currSequence).videos.Length = 1 Then Comunication.ShowTenth(CLng(sliderTime.Value))
         End If
-        refreshChannelList()
-        refreshChannel()
-        ' The position is pushed to the controller live only for sequences without media, and
-        ' never while playing or right after a player action. Other sequences send it on mouse
-        ' release instead.
-        If Comunication.ConnectionState And Not Reproduciendo And Not WaitAfterPlayerAction And prog(prog.currSequence).audios.Length = 1 And prog(prog.currSequence).videos.Length = 1 Then Comunication.ShowTenth(CLng(sliderTime.Value))
     End Sub
 
     Private Sub sliderTime_PreviewMouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles sliderTime.PreviewMouseLeftButtonUp
