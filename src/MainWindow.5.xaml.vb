@@ -872,7 +872,7 @@ Partial Public Class MainWindow
                 res(0) = 255
                 res(1) = 0
                 If Not (component < 255) Then component = 254
-                res(2) = 255 - component + 1
+                res(2) = 255 - component
             Case 6              'White to Black
                 res(0) = 255 - component
                 res(1) = 255 - component
