@@ -419,7 +419,7 @@ Partial Public Class MainWindow
         If color(0) = color(1) And color(0) = color(2) Then
             intYcolor = 6
             yPos = (255 - color(0))
-        ElseIf color(0) > color(1) And color(0) > color(2) Then
+        ElseIf color(0) >= color(1) And color(0) > color(2) Then
             If color(1) > color(2) Then 'G>B
                 intYcolor = 0
                 yPos = color(1)
@@ -444,8 +444,8 @@ Partial Public Class MainWindow
                 yPos = color(2)
             End If
         Else
-            ' Two channels tied for the largest value, such as R = G > B, fail both tests above
-            ' and land here. Blue-dominant colours land here too.
+            ' Blue-dominant colours land here, and so do G = B > R (cyan) and R = B > G (magenta).
+            ' R = G > B is taken above as band 0, so yellow sits at the end of band 0.
             If color(0) > color(1) Then 'R>G
                 intYcolor = 4
                 yPos = color(0)
@@ -472,7 +472,7 @@ Partial Public Class MainWindow
         If color(0) = color(1) And color(0) = color(2) Then
             intYcolor = 6
             yPos = 255 - color(0)
-        ElseIf color(0) > color(1) And color(0) > color(2) Then
+        ElseIf color(0) >= color(1) And color(0) > color(2) Then
             If color(1) > color(2) Then 'G>B
                 intYcolor = 0
                 yPos = color(1)
