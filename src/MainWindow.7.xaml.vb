@@ -383,10 +383,11 @@ Partial Public Class MainWindow
             End If
 
             ' VB And binds tighter than Or, so this reads: (moved more than 1 and strictly between
-            ' neighbours) or first reach of time 0 or first reach of the right edge. The edge
-            ' clauses pin the point exactly at an end even though 0 is not strictly above a lower
-            ' bound of 0. Once xOrig equals that edge, they stop firing.
-            If ((xOrig - xActual > 1) Or (xOrig - xActual < -1) Or (yOrig - yActual > 1) Or (yOrig - yActual < -1)) And (xActual > xLastpoint) And (xActual < yNextpoint) Or xActual = 0 And xOrig <> 0 Or (xActual = convertXtoDecimas(canvasChannelGraph.Width) And xOrig <> convertXtoDecimas(canvasChannelGraph.Width)) Then
+            ' neighbours) or the first point's first reach of time 0 or the last point's first
+            ' reach of the right edge. The edge clauses pin an end point exactly at its end even
+            ' though 0 is not strictly above a lower bound of 0; points with a neighbour on that
+            ' side stay bounded by it. Once xOrig equals that edge, they stop firing.
+            If ((xOrig - xActual > 1) Or (xOrig - xActual < -1) Or (yOrig - yActual > 1) Or (yOrig - yActual < -1)) And (xActual > xLastpoint) And (xActual < yNextpoint) Or xActual = 0 And xOrig <> 0 And PointToMove(0) = 0 Or (xActual = convertXtoDecimas(canvasChannelGraph.Width) And xOrig <> convertXtoDecimas(canvasChannelGraph.Width) And PointToMove(0) = VectorPoints.Length - 2) Then
 
                 If e.GetPosition(canvasChannelGraph).X > canvasChannelGraph.Width - 1 Then
                     VectorPoints(PointToMove(0)).Decimas = convertXtoDecimas(canvasChannelGraph.Width)
