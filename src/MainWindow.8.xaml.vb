@@ -226,11 +226,11 @@ Partial Public Class MainWindow
                     frm.LabelDesplazar.Visibility = Windows.Visibility.Visible
                     frm.SegundosAdesplazar.Visibility = Windows.Visibility.Visible
                     posOfPoint = i
+                    isValidPoint = True
                     Exit For
                 Else
                     ' A point close in time but not in height marks the click invalid, and no
-                    ' dialog opens. The flag stays False even if a later point in the loop
-                    ' matches.
+                    ' dialog opens, unless a later point in the loop matches.
                     isValidPoint = False
                 End If
             End If
