@@ -617,8 +617,13 @@ Namespace My
                     ' above keeps Add from meeting a duplicate key.
                     m_WindowBeingCreated.Add(GetType(T), Nothing)
                     ' The New constraint allows this parameterless call, so a window whose
-                    ' constructor needs arguments cannot be a default instance.
-                    Return New T()
+                    ' constructor needs arguments cannot be a default instance. The entry is
+                    ' removed once New T() returns or throws, so T can be created again later.
+                    Try
+                        Return New T()
+                    Finally
+                        m_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 End If
                 Return Instance
             End Function
