@@ -203,7 +203,7 @@ Partial Public Class MainWindow
                 'Define a posição inicial - - -
                 playedTime = prog(prog.currSequence).videos(i).StartTime - (mFuncs.str2Tenths(lblSliderBegin.Content))
 
-                rctVideo(i).SetValue(Canvas.LeftProperty, sliderTime.Margin.Left + 6)
+                rctVideo(i).SetValue(Canvas.LeftProperty, sliderTime.Margin.Left + 6 + playedTime * ratioWidth)
 
                 canvasChannelList.Children.Add(rctVideo(i))
             End If
@@ -243,7 +243,7 @@ Partial Public Class MainWindow
                 'Define a posição inicial - - -
                 playedTime = prog(prog.currSequence).audios(i).StartTime - (mFuncs.str2Tenths(lblSliderBegin.Content))
 
-                rctVideo(i).SetValue(Canvas.LeftProperty, sliderTime.Margin.Left + 6)
+                rctVideo(i).SetValue(Canvas.LeftProperty, sliderTime.Margin.Left + 6 + playedTime * ratioWidth)
 
                 canvasChannelList.Children.Add(rctVideo(i))
             End If
