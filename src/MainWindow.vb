@@ -12,7 +12,7 @@ Partial Public Class MainWindow
     Inherits Window
 
     ''' <summary>
-    ''' Rebuilds the whole channel timeline from the current sequence on every call. It draws, in
+    ''' Rebuilds the whole channel timeline from the current sequence on every call. It adds, in
     ''' order, the playhead, the selection highlight, the media bars, the link bars, and then the
     ''' PWM, RGB, RGBW and output rows. Every sequence array is walked only up to Length - 2, so its
     ''' last slot is never drawn and a Length of 1 means no entries. Rows are stacked on one index
@@ -72,6 +72,8 @@ Partial Public Class MainWindow
         vLine.X2 = vLine.X1
         vLine.Y2 = canvasChannelList.ActualHeight
         vLine.Stroke = System.Windows.Media.Brushes.Red
+        ' Added first, so it is raised above the highlight and the bars added after it.
+        vLine.SetValue(Panel.ZIndexProperty, 1)
         canvasChannelList.Children.Add(vLine)
 
         'Destaque do canal selecionado
