@@ -245,7 +245,7 @@ Partial Public Class MainWindow
 				End If
 			Else
 				levelGuide = tenths2String(str2Tenths(lblSliderBegin.Content) + x)
-				If y >= canvasChannelGraph.ActualHeight / 2 Then
+				If y <= canvasChannelGraph.ActualHeight / 2 Then
 					levelGuide = levelGuide & "  -  " & rm.GetString("mainCanvasGraphValueLabel") & ": " & rm.GetString("mainCanvasGraphOnState")
 				Else
 					levelGuide = levelGuide & "  -  " & rm.GetString("mainCanvasGraphValueLabel") & ": " & rm.GetString("mainCanvasGraphOffState")
