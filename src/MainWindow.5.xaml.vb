@@ -269,6 +269,7 @@ Partial Public Class MainWindow
             End If
 
             ProgramChanged = True
+            SaveChangesInUndoChangesArray()
             refreshChannelList()
 
         ElseIf (dlg4.DialogResult = True) Then
