@@ -393,9 +393,7 @@ Partial Public Class MainWindow
             pointPosition = ((canvasChannelGraph.ActualHeight - 10) * (CDbl(((100 - tmpRGBWPoint(i).Value(3)) / 100))) + 5)
             'iternsidad
             If Math.Abs(tmpRGBWPoint(i).Decimas - convertXtoDecimas(X)) <= 20 * prog.deltaT / canvasChannelGraph.ActualWidth Then
-                ' The white test has no Math.Abs, so it holds for every Y from ten pixels above
-                ' the white level downward.
-                If Math.Abs(convertRGBWtoY(tmpRGBWPoint(i).Value) - Y) <= 10 Or pointPosition - Y <= 10 Then
+                If Math.Abs(convertRGBWtoY(tmpRGBWPoint(i).Value) - Y) <= 10 Or Math.Abs(pointPosition - Y) <= 10 Then
                     indexPoint = i
                     Exit For
                 End If
