@@ -172,6 +172,12 @@ Partial Public Class MainWindow
                     times(1) = CLng(reader("StartAtTime"))
                 End If
                 Dim inputChannel As New cInputChannel(CInt(reader("ChannelAddr")), CStr(reader("Name")), actions, times)
+                ' Each input goes to the sequence saved in its idSeq. A file saved before inputs
+                ' carried it has no idSeq column; its inputs keep the idSeq of the last channel row
+                ' read above.
+                For col As Integer = 0 To reader.FieldCount - 1
+                    If reader.GetName(col).Equals("idSeq") Then idSeq = CInt(reader("idSeq"))
+                Next
                 prog(idSeq).addInputChannel(inputChannel)
             End While
             sql.Dispose()

@@ -141,8 +141,9 @@ Partial Public Class MainWindow
                 SaveStatusWindow.ProgressBarValue = AvanceGuardado + 17 / (prog(itr).inChannels.Length - 1) * ichan
                 SaveStatusWindow.UpdateLayout()
                 Application.Current.Dispatcher.Invoke(DispatcherPriority.Background, New Action(Sub() System.Threading.Thread.Sleep(50)))
-                Dim sName, sAddr, sAction0, sAction1, sStarttime As String
+                Dim sName, sIDSeq, sAddr, sAction0, sAction1, sStarttime As String
                 sName = prog(itr).inChannels(ichan).Name
+                sIDSeq = itr.ToString
                 sAddr = prog(itr).inChannels(ichan).Channel.ToString
                 sAction0 = prog(itr).inChannels(ichan).Actions(0).ToString
                 sAction1 = prog(itr).inChannels(ichan).Actions(1).ToString
@@ -165,8 +166,8 @@ Partial Public Class MainWindow
                 End If
 
 
-                myCommand.CommandText = "INSERT INTO INPUTChannels (Name, ChannelAddr, Action0, Action1, StartAtTime) 
-                 VALUES ('" & Replace(sName, "'", "''") & "'," & sAddr & ",'" & sAction0 & "'," & sAction1 & ",'" & sStarttime & "')"
+                myCommand.CommandText = "INSERT INTO INPUTChannels (Name, ChannelAddr, Action0, Action1, StartAtTime, idSeq) 
+                 VALUES ('" & Replace(sName, "'", "''") & "'," & sAddr & ",'" & sAction0 & "'," & sAction1 & ",'" & sStarttime & "'," & sIDSeq & ")"
                 myCommand.ExecuteNonQuery()
             Next
             AvanceGuardado += 17

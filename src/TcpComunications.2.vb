@@ -198,6 +198,7 @@ Partial Public Class TcpComunications
                     Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Background, New Action(AddressOf statusBar.update))
 
                     Dim name As String = prog(i).inChannels(j).Name
+                    Dim idSeq As String = i.ToString()
                     Dim chan As String = prog(i).inChannels(j).Channel.ToString()
                     ' Actions(0) and Actions(1) are both read, so every input channel needs at
                     ' least two actions.
@@ -221,10 +222,10 @@ Partial Public Class TcpComunications
                         action1 = "6"
                     End If
 
-                    ' Input rows carry no idSeq or idChannel and do not advance the count.
+                    ' Input rows carry their idSeq but no idChannel and do not advance the count.
                     ' StartAtTime stays empty unless a 4 was remapped.
-                    cmd.CommandText = "INSERT INTO INPUTChannels (Name, ChannelAddr, Action0, Action1, StartAtTime) 
-                 VALUES (@name," & chan & ",'" & action & "'," & action1 & ",'" & startAt & "')"
+                    cmd.CommandText = "INSERT INTO INPUTChannels (Name, ChannelAddr, Action0, Action1, StartAtTime, idSeq) 
+                 VALUES (@name," & chan & ",'" & action & "'," & action1 & ",'" & startAt & "'," & idSeq & ")"
                     cmd.Parameters.Clear()
                     cmd.Parameters.AddWithValue("@name", If(name, ""))
 
