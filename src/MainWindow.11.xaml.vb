@@ -315,8 +315,19 @@ Partial Public Class MainWindow
             Dim path2 = dlg.FileName
 
             ' The target folder is the folder of dlg.FileName. It is deleted with all its contents
-            ' and recreated, so anything already in it is lost.
-            If My.Computer.FileSystem.DirectoryExists(System.IO.Path.GetDirectoryName(path2)) = True Then
+            ' and recreated, so anything already in it is lost, unless a media file of the program
+            ' sits in it (a program opened from this folder and exported back to it): then it is
+            ' kept, and the copy below skips the media already there.
+            Dim mediaEnCarpeta As Boolean = False
+            For seq = 0 To 6
+                For i = 0 To prog(seq).audios.Length - 2
+                    If prog(seq).audios(i).FileName.StartsWith(System.IO.Path.GetDirectoryName(path2) & "\", StringComparison.OrdinalIgnoreCase) Then mediaEnCarpeta = True
+                Next
+                For i = 0 To prog(seq).videos.Length - 2
+                    If prog(seq).videos(i).FileName.StartsWith(System.IO.Path.GetDirectoryName(path2) & "\", StringComparison.OrdinalIgnoreCase) Then mediaEnCarpeta = True
+                Next
+            Next
+            If My.Computer.FileSystem.DirectoryExists(System.IO.Path.GetDirectoryName(path2)) = True And Not mediaEnCarpeta Then
                 'Delete if the folder exists
                 My.Computer.FileSystem.DeleteDirectory(System.IO.Path.GetDirectoryName(path2), FileIO.DeleteDirectoryOption.DeleteAllContents)
             Else
@@ -390,10 +401,10 @@ Partial Public Class MainWindow
                         sql.Parameters.AddWithValue("@StartTime", time)
                         sql.ExecuteNonQuery()
 
-                        ' If the file is already at the destination, nothing is copied. Opening
-                        ' the destination with FileMode.Create would truncate the very file being
-                        ' read.
-                        If path1 = path3 Then
+                        ' If the file is already at the destination (the same path in any letter
+                        ' case, as Windows compares them), nothing is copied. Opening the
+                        ' destination with FileMode.Create would truncate the very file being read.
+                        If String.Equals(path1, path3, StringComparison.OrdinalIgnoreCase) Then
                         Else
                             'Copier le fichier
                             Dim sourceStream As New IO.FileStream(path1, IO.FileMode.Open, System.IO.FileAccess.Read)
@@ -456,7 +467,7 @@ Partial Public Class MainWindow
 
                         ' Same rule as for audio: a file already in the export folder is not
                         ' copied onto itself.
-                        If path1 = path3 Then
+                        If String.Equals(path1, path3, StringComparison.OrdinalIgnoreCase) Then
                         Else
                             'Copier le fichier
                             Dim sourceStream As New IO.FileStream(path1, IO.FileMode.Open, System.IO.FileAccess.Read)
