@@ -79,6 +79,7 @@ Partial Public Class MainWindow
                 ' UICancelOption.DoNothing means a cancel in the copy dialog does not throw.
                 My.Computer.FileSystem.CopyFile("C:\PELTARO\temp\temp.db", NuevoPath, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
                 LastSavedFileName = NuevoPath
+                ProgramChanged = False
 
                 Title = "PELTARO L800" & " (" & Path.GetFileNameWithoutExtension(NuevoPath) & ")"
             End If
