@@ -155,10 +155,10 @@ Partial Public Class MainWindow
                 actions(0) = CInt(reader("Action0"))
                 actions(1) = CInt(reader("Action1"))
                 Dim times(2) As Long
-                ' Action codes 5 and 6 are stored one higher than the in-memory codes 4 and 5, and
-                ' for them StartAtTime goes in times(0). For example, Action0 = 6 with StartAtTime
-                ' = 300 gives actions(0) = 5 and times = {300, 0, 0}. For every other action
-                ' StartAtTime goes in times(1).
+                ' Action codes 5 and 6 are stored one higher than the in-memory codes 4 and 5, in
+                ' both actions. For such an Action0 StartAtTime goes in times(0). For example,
+                ' Action0 = 6 with StartAtTime = 300 gives actions(0) = 5 and times = {300, 0, 0}.
+                ' For every other Action0 StartAtTime goes in times(1).
                 If actions(0) = 5 Then
                     actions(0) = 4
                     times(0) = CLng(reader("StartAtTime"))
@@ -170,6 +170,11 @@ Partial Public Class MainWindow
                 Else
                     times(0) = 0
                     times(1) = CLng(reader("StartAtTime"))
+                End If
+                If actions(1) = 5 Then
+                    actions(1) = 4
+                ElseIf actions(1) = 6 Then
+                    actions(1) = 5
                 End If
                 Dim inputChannel As New cInputChannel(CInt(reader("ChannelAddr")), CStr(reader("Name")), actions, times)
                 ' Each input goes to the sequence saved in its idSeq. A file saved before inputs
