@@ -87,6 +87,7 @@ Partial Public Class TcpComunications
     Public Sub ShowTenth(ByVal mTenth As Long)
         If (ThreadRunning = False) Then
 
+            ThreadRunning = True
             ' The caller is held until the send thread has finished.
             ComunicationsThread = New Thread(Sub() mShowTenth(mTenth))
             ComunicationsThread.Start()
@@ -99,6 +100,7 @@ Partial Public Class TcpComunications
 
     Public Sub PlayFromTenth(ByVal mTenth As Long)
         If (ThreadRunning = False) Then
+            ThreadRunning = True
             ComunicationsThread = New Thread(Sub() mPlayFromTenth(mTenth))
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
@@ -110,6 +112,7 @@ Partial Public Class TcpComunications
 
     Public Sub PlayerPause()
         If (ThreadRunning = False) Then
+            ThreadRunning = True
             ComunicationsThread = New Thread(Sub() mPlayerPause())
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
@@ -120,6 +123,7 @@ Partial Public Class TcpComunications
     End Sub
     Public Sub PlayerStop()
         If (ThreadRunning = False) Then
+            ThreadRunning = True
             ComunicationsThread = New Thread(Sub() mPlayerStop())
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
@@ -134,6 +138,7 @@ Partial Public Class TcpComunications
             ' Unlike the other commands, this returns at once without waiting for the ping to
             ' finish.
             ' The ping's thread is not stored in ComunicationsThread, which a command waits on.
+            ThreadRunning = True
             Dim pingThread As New Thread(Sub() mSendPing())
             pingThread.Start()
         End If
@@ -142,6 +147,7 @@ Partial Public Class TcpComunications
 
     Public Function SendWIFIconfiguration(ByVal SSID As String, Password As String)
         If (ThreadRunning = False) Then
+            ThreadRunning = True
             ComunicationsThread = New Thread(Sub() ThreadSucces = mSendWIFIconfiguration(SSID, Password))
             ComunicationsThread.Start()
             While ComunicationsThread.IsAlive
@@ -155,6 +161,9 @@ Partial Public Class TcpComunications
     End Function
     Public Sub SendAllCurrentColors(ByVal prog As cProgram, ByVal Tenth As Integer, Optional ByVal out As Integer = -1, Optional ByVal outVal As Integer = -1)
         If (ThreadRunning = False) Then
+            ' Set before the thread starts, so a second send or a ping right after this call
+            ' finds it set and does not write to the stream at the same time.
+            ThreadRunning = True
             ComunicationsThread = New Thread(Sub() mSendAllCurrentColors(prog, Tenth, out, outVal))
             ComunicationsThread.Start()
         End If
