@@ -176,7 +176,7 @@ Partial Public Class TcpComunications
                             Dim progressAudio As Integer
                             ' Each file is worth 0 to 1000 progress units, and the label divides
                             ' by 10 to show a percent. In the shown code NumAudFiles stays 0, so
-                            ' the bar starts at 0. For example, Position 30000 of fileLenght 59999
+                            ' the bar starts at 0. For example, Position 30000 of a 60000-byte file
                             ' gives 500, shown as 50%.
                             progressAudio = NumAudFiles * 1000
                             dlgStatus.ProgressBarValue = progressAudio
@@ -240,7 +240,7 @@ Partial Public Class TcpComunications
 
 
                                             'PROGRESS_BAR BAREJANT PER TOT
-                                            dlgStatus.ProgressBarValue = max_progressBar + CInt(fs.Position / fileLenght * 1000)
+                                            dlgStatus.ProgressBarValue = max_progressBar + CInt(fs.Position / fs.Length * 1000)
                                             dlgStatus.lblGuardando.Content = "Copiando archivos media... " & (dlgStatus.ProgressBarValue \ 10).ToString & "%"
                                             dlgStatus.UpdateLayout()
                                             Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, New Action(AddressOf dlgStatus.UpdateProgressBar))
@@ -384,7 +384,7 @@ Partial Public Class TcpComunications
                                                 End If
 
                                                 'PROGRESS_BAR BAREJANT PER TOT
-                                                dlgStatus.ProgressBarValue = max_progressBar + CInt(fs.Position / fileLenght * 1000)
+                                                dlgStatus.ProgressBarValue = max_progressBar + CInt(fs.Position / fs.Length * 1000)
                                                 dlgStatus.lblGuardando.Content = "Copiando archivos media... " & (dlgStatus.ProgressBarValue \ 10).ToString & "%"
                                                 dlgStatus.UpdateLayout()
                                                 Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, New Action(AddressOf dlgStatus.UpdateProgressBar))
