@@ -195,12 +195,12 @@ Partial Public Class TcpComunications
                 Case 2
                     Dim receiveBuffer As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
                     Try
-                        ' The reply check below runs even after a failed read, so the retry count,
-                        ' not the Catch, decides the next state.
+                        ' A failed read goes to the failure path; only a wrong reply is resent.
                         networkStream.Read(receiveBuffer, 0, tcpClient.ReceiveBufferSize)
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         COMMstate = 4
+                        Exit Select
                     End Try
 
                     Dim receivedMessage As String = Encoding.ASCII.GetString(receiveBuffer)
@@ -279,6 +279,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         COMMstate = 3
+                        Exit Select
                     End Try
                     Dim receivedMessage As String = Encoding.ASCII.GetString(receiveBuffer)
                     If receivedMessage.Substring(0, 14).Equals("#DISCONNECT_OK") Then
@@ -376,6 +377,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sendColorHDLRstate = 3
+                        Exit Select
                     End Try
                     Dim receivedMessage As String = Encoding.ASCII.GetString(receiveBuffer)
                     ' The reply is matched on its first 11 characters only. The buffer decodes to
@@ -473,6 +475,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sendColorHDLR_NCstate = 3
+                        Exit Select
                     End Try
 
                     Dim receivedMessage As String = Encoding.ASCII.GetString(receiveBuffer)

@@ -73,6 +73,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         x = 3
+                        Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     ' Only the first 10 characters count; anything after the acknowledgement in
@@ -168,6 +169,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         x = 3
+                        Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     ' 12 characters, the full length of this acknowledgement.
@@ -252,6 +254,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         x = 3
+                        Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     If str.Substring(0, 10).Equals("#SC_OUT_OK") Then
@@ -333,6 +336,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         x = 3
+                        Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     If str.Substring(0, 12).Equals("#SCNC_OUT_OK") Then
@@ -416,6 +420,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         x = 3
+                        Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     ' The reply must start with "#SC_RGB_OK"; later characters are ignored.

@@ -77,6 +77,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         stateConnection = 3
+                        Exit Select
                     End Try
 
                     Dim ReceivedString As String = Encoding.ASCII.GetString(tmpBytes)
@@ -198,6 +199,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         stateConnection = 3
+                        Exit Select
                     End Try
 
                     Dim ReceivedString As String = Encoding.ASCII.GetString(tmpBytes)
@@ -307,6 +309,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         stateConnection = 3
+                        Exit Select
                     End Try
 
                     Dim ReceivedString As String = Encoding.ASCII.GetString(tmpBytes)
@@ -415,6 +418,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         stateConnection = 3
+                        Exit Select
                     End Try
 
                     Dim ReceivedString As String = Encoding.ASCII.GetString(tmpBytes)
@@ -514,6 +518,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         stateConnection = 3
+                        Exit Select
                     End Try
 
                     Dim ReceivedString As String = Encoding.ASCII.GetString(tmpBytes)

@@ -50,6 +50,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sw = 3
+                        Exit Select
                     End Try
                     DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
                     ' Only the first 9 characters are compared, so the unused zero bytes after the
@@ -131,6 +132,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sw = 3
+                        Exit Select
                     End Try
                     DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
                     ' "#STOP_OK" is 8 characters, hence the shorter prefix.
@@ -329,6 +331,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sw = 3
+                        Exit Select
                     End Try
                     DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
                     If DTReceive.Substring(0, 10).Equals("#C_WIFI_OK") Then
@@ -412,6 +415,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sw = 3
+                        Exit Select
                     End Try
                     ' Replies are decoded as ASCII, even though the request is sent as UTF-8.
                     DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
@@ -545,6 +549,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         sw = 3
+                        Exit Select
                     End Try
                     DTReceive = ASCIIEncoding.ASCII.GetString(bytes)
                     If DTReceive.Substring(0, ack.Length).Equals(ack) Then

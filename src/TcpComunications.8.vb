@@ -38,6 +38,7 @@ Partial Public Class TcpComunications
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         state = 3
+                        Exit Select
                     End Try
                     returndata = Encoding.ASCII.GetString(bytes)
                     ' Only the first eight characters are compared, and anything after them is
