@@ -161,6 +161,8 @@ Partial Public Class TcpComunications
                     ' client is built if either the socket or mIsConnected says the link is down.
                     If tcpClient.Connected = False Or mIsConnected = False Then
                         Try
+                            ' The previous client, connected or failed, is closed before it is replaced.
+                            tcpClient.Close()
                             tcpClient = New TcpClient()
                             ' Timeouts are set before Connect so that every later Read and Write
                             ' on this stream gives up after CommsTimeoutMs.
