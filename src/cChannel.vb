@@ -130,7 +130,7 @@ Public Class cPWMChannel
     Public Sub removePoint(ByVal pt As cPWMPoint)
         Dim idx As Integer
         Dim remove_idx As Integer = -1
-        For idx = 0 To mPoints.Length - 1
+        For idx = 0 To mPoints.Length - 2
             ' Matches on time and value, and removes only the first match.
             If mPoints(idx).Decimas = pt.Decimas And mPoints(idx).Value = pt.Value Then
                 remove_idx = idx
@@ -375,7 +375,7 @@ Public Class cRGBChannel
     Public Sub removePoint(ByVal pt As cRGBPoint)
         Dim idx As Integer
         Dim remove_idx As Integer = -1
-        For idx = 0 To mPoints.Length - 1
+        For idx = 0 To mPoints.Length - 2
             ' Matches on time only, and removes the first point at that time.
             If mPoints(idx).Decimas = pt.Decimas Then
                 remove_idx = idx

@@ -51,6 +51,12 @@ Public Class ChannelTests
         ch.removePoint(New cPWMPoint(100, 20, ""))
         Assert.Equal(2, ch.Points.Length)
         Assert.Equal(300, ch.Points(0).Decimas)
+        ' A point that is not stored, or any point on an empty channel, removes nothing.
+        ch.removePoint(New cPWMPoint(300, 61, ""))
+        Assert.Equal(2, ch.Points.Length)
+        Dim empty As New cPWMChannel(1, "E", False)
+        empty.removePoint(New cPWMPoint(300, 60, ""))
+        Assert.Equal(1, empty.Points.Length)
     End Sub
 
     <Fact>
@@ -62,6 +68,11 @@ Public Class ChannelTests
         Assert.Equal(New cRGBPoint() {early, late, Nothing}, ch.Points)
         ch.removePoint(New cRGBPoint(200, 0, 0, 0, "", 0, 0, 0))
         Assert.Equal(New cRGBPoint() {early, Nothing}, ch.Points)
+        ch.removePoint(New cRGBPoint(100, 0, 0, 0, "", 0, 0, 0))
+        Assert.Equal(New cRGBPoint() {early, Nothing}, ch.Points)
+        Dim empty As New cRGBChannel(1, "E")
+        empty.removePoint(early)
+        Assert.Equal(New cRGBPoint() {Nothing}, empty.Points)
     End Sub
 
     <Fact>
