@@ -153,7 +153,7 @@ Public Class cPWMChannel
     End Sub
 
     Public Function getValueAtTenth(ByVal tenth As Long) As [Decimal]
-        Dim ant_pt As New cPWMPoint(0, 0, "")
+        Dim ant_pt As cPWMPoint = mPoints(0)
 
         ' With no points, the value is 0 at every tenth.
         If mPoints.Length < 2 Then
@@ -398,7 +398,7 @@ Public Class cRGBChannel
     ''' Returns black when there are no points, and also before the first point.
     ''' </summary>
     Public Function getValueAtTenth(ByVal tenth As Integer) As Byte()
-        Dim ant_pt As New cRGBPoint(0, 0, 0, 0, "", 0, 0, 0)
+        Dim ant_pt As cRGBPoint = mPoints(0)
         Dim v(2) As Byte
 
         If mPoints.Length < 2 Then

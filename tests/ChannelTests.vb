@@ -6,6 +6,10 @@ Public Class ChannelTests
         ch.addPoint(New cPWMPoint(100, 20, ""))
         ch.addPoint(New cPWMPoint(300, 60, ""))
         Assert.Equal({10D, 40D, 60D}, {ch.getValueAtTenth(50), ch.getValueAtTenth(200), ch.getValueAtTenth(400)})
+        ' A lone point at tenth 0 is held from the start.
+        Dim flat As New cPWMChannel(1, "F", False)
+        flat.addPoint(New cPWMPoint(0, 50, ""))
+        Assert.Equal(50D, flat.getValueAtTenth(100))
     End Sub
 
     <Fact>
@@ -18,6 +22,9 @@ Public Class ChannelTests
         Assert.Equal(New Byte() {50, 100, 75}, ch.getValueAtTenth(100))
         Assert.Equal(New Byte() {100, 150, 112}, ch.getValueAtTenth(150))
         Assert.Equal(New Byte() {150, 150, 150}, ch.getValueAtTenth(200))
+        Dim flat As New cRGBChannel(1, "F")
+        flat.addPoint(New cRGBPoint(0, 10, 20, 30, "", 0, 0, 0))
+        Assert.Equal(New Byte() {10, 20, 30}, flat.getValueAtTenth(100))
     End Sub
 
     <Fact>
