@@ -48,7 +48,7 @@ Module mFuncs
 			Dim sp = time.Split(":"c, ","c)
 			Dim Hrs, Min, Sec, Cnt As Integer
 
-			If sp.Length > 0 Then
+			If sp(0) <> "" Then
 				Hrs = CInt(sp(0))
 			Else
 				Hrs = 0

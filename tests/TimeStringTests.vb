@@ -32,6 +32,7 @@ Public Class TimeStringTests
                       Assert.Equal(0L, mFuncs.str2Tenths(""))
                       Assert.Equal(36000L, mFuncs.str2Tenths("1"))
                       Assert.Equal(600L, mFuncs.str2Tenths("0:1"))
+                      Assert.Equal(600L, mFuncs.str2Tenths(":1"))
                       Assert.Equal(45296L, mFuncs.str2Tenths("1:15:29:6"))
                   End Sub)
     End Sub
