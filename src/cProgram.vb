@@ -29,10 +29,13 @@ Public Class cProgram
     End Sub
 
     Public Sub copySequence(ByVal origen As Integer, ByVal destino As Integer)
-        ' This stores the same object in both slots rather than a copy. Setting Day therefore acts
-        ' on that one shared object. CloneSeq is the method that builds separate channel and point
-        ' objects.
-        mSequences(destino) = mSequences(origen)
+        ' destino gets a new sequence filled by CloneSeqToNewSeq from origen, so the two days share
+        ' no sequence, channel or point objects.
+        Dim sel As Integer = mCurrSequence
+        mCurrSequence = origen
+        mSequences(destino) = New cSequence(destino)
+        CloneSeqToNewSeq(mSequences(destino), True)
+        mCurrSequence = sel
         mSequences(destino).Day = destino
     End Sub
 
@@ -66,7 +69,7 @@ Public Class cProgram
 
         End Get
         Set(ByVal value As cSequence)
-            If idx <= 3 Then
+            If idx <= 6 Then
                 mSequences(idx) = value
             End If
         End Set

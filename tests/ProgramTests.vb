@@ -69,6 +69,23 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub EveryDaySlotCanBeReplacedAndACopiedDayIsADayOfItsOwn()
+        Dim prog As New cProgram("P", "")
+        For n = 0 To 6
+            Dim seq As New cSequence(n)
+            prog(n) = seq
+            Assert.Same(seq, prog(n))
+        Next
+        prog(1).addPWMChannel(New cPWMChannel(0, "H", False))
+        prog.copySequence(1, 3)
+        Assert.NotSame(prog(1), prog(3))
+        Assert.Equal({1, 3}, {prog(1).Day, prog(3).Day})
+        Assert.Equal("H", prog(3).pwmChannels(0).Name)
+        prog(3).addPWMChannel(New cPWMChannel(1, "J", False))
+        Assert.Equal(2, prog(1).pwmChannels.Length)
+    End Sub
+
+    <Fact>
     Public Sub ResetSequenceEmptiesAndClearsOnlyThatDay()
         Dim prog As New cProgram("P", "")
         prog(0).Ciclic = "TRUE"
