@@ -251,8 +251,9 @@ Public Class cAudio
 
 
     ''' <summary>
-    ''' Decodes one tenth of a second starting at tenth*100 ms, opening a new decoder on every call.
-    ''' For tenth 25 that is 2500 to 2600 ms. At 44100 Hz 16-bit stereo, 100 ms is 17640 bytes.
+    ''' Decodes one tenth of a second starting at tenth*100 ms, opening and closing a decoder on
+    ''' every call. For tenth 25 that is 2500 to 2600 ms. At 44100 Hz 16-bit stereo, 100 ms is
+    ''' 17640 bytes.
     ''' </summary>
     Public Function getAudioStream(tenth As Long) As Byte()
         Dim audsource As IWaveSource
@@ -263,10 +264,12 @@ Public Class cAudio
         endtime = New TimeSpan(0, 0, 0, 0, (tenth + 1) * 100)
         audsource.SetPosition(starttime)
         Dim bytes_pedidos = audsource.GetBytes(endtime - starttime)
-        ' A VB array bound is the last index, so the buffer holds one byte more than requested. It
-        ' is returned whole whatever Read reports.
-        Dim buffer(bytes_pedidos) As Byte
+        ' A VB array bound is the last index, so the buffer holds exactly the bytes requested, and
+        ' it is cut to the bytes Read reports.
+        Dim buffer(bytes_pedidos - 1) As Byte
         Dim bytes_leidos = audsource.Read(buffer, 0, bytes_pedidos)
+        audsource.Dispose()
+        ReDim Preserve buffer(bytes_leidos - 1)
         Return buffer
     End Function
 

@@ -258,7 +258,7 @@ Public Class cVideo
 
     ''' <summary>
     ''' Returns the decoded bytes for one tenth-second slice. For tenth = 902, that is 90200 ms to
-    ''' 90300 ms. The codec is reopened on every call.
+    ''' 90300 ms. The codec is reopened, and closed again, on every call.
     ''' </summary>
     Function getAudioStream(ByVal tenth As Long) As Byte()
         ' If the file is missing, the caller gets this one-element array.
@@ -271,8 +271,10 @@ Public Class cVideo
             aux_wave.SetPosition(ini)
             ' GetBytes turns the 100 ms span into a byte count for the source's own sample format.
             Dim numBytes As Long = aux_wave.GetBytes(fin - ini)
-            ReDim aux_buffer(numBytes)
+            ReDim aux_buffer(numBytes - 1)
             Dim aux_data As Integer = aux_wave.Read(aux_buffer, 0, numBytes)
+            aux_wave.Dispose()
+            ReDim Preserve aux_buffer(aux_data - 1)
             mValidDirectory = True
         Else
             mValidDirectory = False

@@ -47,6 +47,28 @@ Public Class SequenceTests
     End Sub
 
     <Fact>
+    Public Sub AudioSliceHoldsTheBytesOfItsTenthAndReleasesTheFile()
+        ' 8000 Hz, 8-bit mono: 800 bytes a tenth; the file holds 1000 bytes of 7s.
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "slice" & Guid.NewGuid().ToString("N") & ".wav")
+        Using w As New IO.BinaryWriter(IO.File.Create(path))
+            w.Write("RIFF".ToCharArray()) : w.Write(36 + 1000) : w.Write("WAVEfmt ".ToCharArray())
+            w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(1)) : w.Write(8000) : w.Write(8000) : w.Write(CShort(1)) : w.Write(CShort(8))
+            w.Write("data".ToCharArray()) : w.Write(1000) : w.Write(Enumerable.Repeat(CByte(7), 1000).ToArray())
+        End Using
+        Try
+            Dim aud = Clip(Of cAudio)(0, 2)
+            aud.FileName = path
+            Assert.Equal(Enumerable.Repeat(CByte(7), 800), aud.getAudioStream(0))
+            Assert.Equal(Enumerable.Repeat(CByte(7), 200), aud.getAudioStream(1))
+            ' No decoder is left holding the file.
+            Using IO.File.Open(path, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+            End Using
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GroupMembersAreListedBehindTheFirstAndAGroupHoldsOneTypeThatAnyMemberCanLeave()
         Dim seq As New cSequence(0)
         For Each name In {"A", "B", "C", "D"}

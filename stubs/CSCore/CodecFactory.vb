@@ -65,6 +65,11 @@ Namespace CSCore.Codecs
             Return total
         End Function
 
+        ''' <summary>Closes the decoder and the file it reads.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            mReader.Dispose()
+        End Sub
+
         Private Function BlockAlign() As Integer
             Return Math.Max(1, CInt(mReader.WaveFormat.BlockAlign))
         End Function
