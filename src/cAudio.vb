@@ -76,9 +76,11 @@ Public Class cAudio
         prcs.Start()
         Dim sr As System.IO.StreamReader = prcs.StandardOutput
         Dim se As System.IO.StreamReader = prcs.StandardError
+        ' stderr is read at the same time as stdout, so a long report cannot fill its pipe.
+        Dim se1Task = se.ReadToEndAsync()
         s = sr.ReadToEnd
         Dim se1 As String
-        se1 = se.ReadToEnd
+        se1 = se1Task.Result
 
         mVideoStreams = 0
         mAudioStreams = 0
@@ -145,9 +147,11 @@ Public Class cAudio
         prcs.Start()
         Dim sr As System.IO.StreamReader = prcs.StandardOutput
         Dim se As System.IO.StreamReader = prcs.StandardError
+        ' stderr is read at the same time as stdout, so a long report cannot fill its pipe.
+        Dim se1Task = se.ReadToEndAsync()
         s = sr.ReadToEnd
         Dim se1 As String
-        se1 = se.ReadToEnd
+        se1 = se1Task.Result
 
         mAudioStreams = 0
         mVideoStreams = 0

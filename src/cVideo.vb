@@ -184,8 +184,10 @@ Public Class cVideo
         aux_proc.Start()
         Dim aux_output As StreamReader = aux_proc.StandardOutput
         Dim aux_error As StreamReader = aux_proc.StandardError
+        ' stderr is read at the same time as stdout, so a long report cannot fill its pipe.
+        Dim auxErrorTask = aux_error.ReadToEndAsync()
         Dim auxOutput As String = aux_output.ReadToEnd()
-        Dim auxError As String = aux_error.ReadToEnd()
+        Dim auxError As String = auxErrorTask.Result
         Dim outputAux() As String
         Dim outputAux2() As String
         Dim auxInfo As String = ""
