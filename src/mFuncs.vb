@@ -8,9 +8,6 @@ Module mFuncs
 		Dim tenthSec As Integer = CInt(tenths Mod 10)
 
 		Dim stTo_Print As String
-		Dim lastTime As Decimal
-		lastTime = tenths Mod 600
-		lastTime = lastTime / 10
 
 		If hrs > 9 Then
 			stTo_Print = hrs.ToString & ":"
