@@ -274,9 +274,9 @@ Public Class cVideo
             ' GetBytes turns the 100 ms span into a byte count for the source's own sample format.
             Dim numBytes As Long = aux_wave.GetBytes(fin - ini)
             ReDim aux_buffer(numBytes - 1)
-            Dim aux_data As Integer = aux_wave.Read(aux_buffer, 0, numBytes)
+            Dim bytesRead As Integer = aux_wave.Read(aux_buffer, 0, numBytes)
             aux_wave.Dispose()
-            ReDim Preserve aux_buffer(aux_data - 1)
+            ReDim Preserve aux_buffer(bytesRead - 1)
             mValidDirectory = True
         Else
             mValidDirectory = False
