@@ -59,8 +59,8 @@ Public Class cAudio
         Dim s As String
         Dim ss() As String
         Dim i As Integer
-        Dim algo As String
-        algo = ""
+        Dim durationText As String
+        durationText = ""
         Dim ii As Integer
         Dim params() As String
 
@@ -109,11 +109,11 @@ Public Class cAudio
                 ' Takes the hh:mm:ss.ff field at a fixed offset and converts it to tenths of a
                 ' second. "00:03:25.47" gives 3*600 + 25*10 + 4 = 2054, and the hundredths digit
                 ' is dropped.
-                algo = ss(i).Substring(13, 11)
-                mDuration = CDbl(algo.Substring(0, 2)) * 36000
-                mDuration += CDbl(algo.Substring(3, 2)) * 600
-                mDuration += CDbl(algo.Substring(6, 2)) * 10
-                mDuration += CDbl(algo.Substring(9, 1))
+                durationText = ss(i).Substring(13, 11)
+                mDuration = CDbl(durationText.Substring(0, 2)) * 36000
+                mDuration += CDbl(durationText.Substring(3, 2)) * 600
+                mDuration += CDbl(durationText.Substring(6, 2)) * 10
+                mDuration += CDbl(durationText.Substring(9, 1))
 
 
             End If
@@ -130,8 +130,8 @@ Public Class cAudio
         Dim s As String
         Dim ss() As String
         Dim i As Integer
-        Dim algo As String
-        algo = ""
+        Dim durationText As String
+        durationText = ""
         Dim ii As Integer
         Dim params() As String
 
@@ -177,11 +177,11 @@ Public Class cAudio
             End If
             If ss(i).Contains("Duration: ") Then
 
-                algo = ss(i).Substring(13, 11)
-                mDuration = CDbl(algo.Substring(0, 2)) * 36000
-                mDuration += CDbl(algo.Substring(3, 2)) * 600
-                mDuration += CDbl(algo.Substring(6, 2)) * 10
-                mDuration += CDbl(algo.Substring(9, 1))
+                durationText = ss(i).Substring(13, 11)
+                mDuration = CDbl(durationText.Substring(0, 2)) * 36000
+                mDuration += CDbl(durationText.Substring(3, 2)) * 600
+                mDuration += CDbl(durationText.Substring(6, 2)) * 10
+                mDuration += CDbl(durationText.Substring(9, 1))
 
 
             End If
