@@ -81,8 +81,8 @@ Public Class cSequence
                             allItems(count) = mOuts(i)
                             count += 1
                             For globalcount = i + 1 To mOuts.Length - 2
-                                If mOUTS(globalcount).Group = mOUTS(i).Group Then
-                                    allItems(count) = mOUTS(globalcount)
+                                If mOuts(globalcount).Group = mOuts(i).Group Then
+                                    allItems(count) = mOuts(globalcount)
                                     count += 1
                                 End If
                             Next
@@ -108,7 +108,7 @@ Public Class cSequence
                 Dim count As Integer = 0
                 Dim enab As Boolean
                 For i = 0 To (mPWMs.Length - 2)
-                    If mPWMS(i).Group = -1 Then                                                                                 ' IF GROUP=-1 ADD NORMAL
+                    If mPWMs(i).Group = -1 Then                                                                                 ' IF GROUP=-1 ADD NORMAL
                         allItems(count) = mPWMs(i)
                         count += 1
                     Else
@@ -122,8 +122,8 @@ Public Class cSequence
                             allItems(count) = mPWMs(i)
                             count += 1
                             For globalcount = i + 1 To mPWMs.Length - 2
-                                If mPWMS(globalcount).Group = mPWMs(i).Group Then
-                                    allItems(count) = mPWMS(globalcount)
+                                If mPWMs(globalcount).Group = mPWMs(i).Group Then
+                                    allItems(count) = mPWMs(globalcount)
                                     count += 1
                                 End If
                             Next
