@@ -64,10 +64,7 @@ Public Class cInputChannel
 
     Public Property str As String
         Get
-            Dim rstr As String
-            rstr = "Input ch " + mChannel.ToString + ": " + Name + Environment.NewLine
-
-            Return rstr
+            Return "Input ch " + mChannel.ToString + ": " + Name + Environment.NewLine
         End Get
         Set(value As String)
 
