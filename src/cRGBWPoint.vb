@@ -96,37 +96,37 @@ Public Class cRGBWPoint
     ''' </summary>
     Function getRGBWPage() As Byte()
 
-        Dim outputState(1) As Byte
+        Dim pageLevel(1) As Byte
 
         If mRed >= mGreen And mRed >= mBlue Then
             If mGreen > mBlue Then
-                outputState(0) = 0
+                pageLevel(0) = 0
                 ' The Decimal to Byte conversion rounds and throws OverflowException outside 0 to
                 ' 255, so levels must stay in byte range.
-                outputState(1) = mGreen
+                pageLevel(1) = mGreen
             Else
-                outputState(0) = 5
-                outputState(1) = mBlue
+                pageLevel(0) = 5
+                pageLevel(1) = mBlue
             End If
         ElseIf mBlue >= mGreen And mBlue >= mRed Then
             If mGreen > mRed Then
-                outputState(0) = 3
-                outputState(1) = mGreen
+                pageLevel(0) = 3
+                pageLevel(1) = mGreen
             Else
-                outputState(0) = 4
-                outputState(1) = mRed
+                pageLevel(0) = 4
+                pageLevel(1) = mRed
             End If
         ElseIf mGreen >= mRed And mGreen >= mBlue Then
             If mBlue > mRed Then
-                outputState(0) = 2
-                outputState(1) = mBlue
+                pageLevel(0) = 2
+                pageLevel(1) = mBlue
             Else
-                outputState(0) = 1
-                outputState(1) = mRed
+                pageLevel(0) = 1
+                pageLevel(1) = mRed
             End If
         End If
 
-        Return outputState
+        Return pageLevel
     End Function
 
     Public Property Time() As String
