@@ -71,7 +71,7 @@ Namespace CSCore.Codecs
         End Sub
 
         Private Function BlockAlign() As Integer
-            Return Math.Max(1, CInt(mReader.WaveFormat.BlockAlign))
+            Return Math.Max(1, mReader.WaveFormat.BlockAlign)
         End Function
 
     End Class
