@@ -38,7 +38,7 @@ Partial Public Class MainWindow
     ' *************************************************************************************
     Private Sub refreshChannel()
         Dim sw As Integer
-        Dim tcount As Integer
+        Dim channelType As Integer
 
         Dim mRectangleBackGround As New Shapes.Rectangle
 
@@ -127,16 +127,16 @@ Partial Public Class MainWindow
         ' Enabled channels were drawn in white above. The selected one is drawn again in yellow so
         ' it lies on top. currSubChannel, not currChannel, indexes the array of its type. Type
         ' codes are 0 PWM, 1 RGB, 2 RGBW and 3 OUT; any other value clears the graph.
-        tcount = prog(prog.currSequence).getChannelType(prog.currChannel)
-        If (tcount = 0) Then
+        channelType = prog(prog.currSequence).getChannelType(prog.currChannel)
+        If (channelType = 0) Then
             refreshPWMChannel(prog.currSubChannel, Brushes.Yellow)
             canvasChannelGraph.Children.Add(mRectangleSelectedchannel)
-        ElseIf (tcount = 1) Then
+        ElseIf (channelType = 1) Then
             refreshRGBChannel(prog.currSubChannel, Brushes.Yellow)
             canvasChannelGraph.Children.Add(mRectangleSelectedchannel)
-        ElseIf (tcount = 2) Then
+        ElseIf (channelType = 2) Then
             refreshRGBWChannel(prog.currSubChannel, Brushes.Yellow)
-        ElseIf (tcount = 3) Then
+        ElseIf (channelType = 3) Then
             refreshOutChannel(prog.currSubChannel, Brushes.Yellow)
             canvasChannelGraph.Children.Add(mRectangleSelectedchannel)
         Else
