@@ -803,12 +803,12 @@ Partial Public Class MainWindow
     '       Converts the X pixel to tenths of second
     ' *************************************************************************************
     Private Function convertXtoDecimas(ByVal x As Double) As Long
-        Dim tometer As Long
+        Dim spanTenths As Long
         ' Visible span in tenths of a second, taken from the begin and end labels of the slider.
-        tometer = mFuncs.str2Tenths(Me.lblSliderEnd.Content) - mFuncs.str2Tenths(Me.lblSliderBegin.Content)
+        spanTenths = mFuncs.str2Tenths(Me.lblSliderEnd.Content) - mFuncs.str2Tenths(Me.lblSliderBegin.Content)
         ' The 10 px offset matches the left offset of the graph. Example: a span of 600 tenths,
         ' ActualWidth 610 and x 310 give 300 * 600 / 600 = 300 tenths. Clicks left of x 10 give 0.
-        convertXtoDecimas = (x - 10) * tometer / (Me.canvasChannelGraph.ActualWidth - 10)
+        convertXtoDecimas = (x - 10) * spanTenths / (Me.canvasChannelGraph.ActualWidth - 10)
         If convertXtoDecimas < 0 Then convertXtoDecimas = 0
     End Function
 
