@@ -348,7 +348,7 @@ Partial Public Class MainWindow
             sql.CommandText = "DELETE FROM Media"
             sql.ExecuteNonQuery()
 
-            Dim dione As Integer = 0
+            Dim doneCount As Integer = 0
             ProgressBarValue = 0
             ' Seven sequences, 0 to 6, are exported. Length - 2 leaves out the last element of
             ' each media array. The copy loops use the same bound, so Tot equals the number of
@@ -368,7 +368,7 @@ Partial Public Class MainWindow
             If Tot > 0 Then
                 For seq = 0 To 6
                     'Etat de la copie
-                    dlgSaving.ProgressBarValue = (dione * 1000) / Tot
+                    dlgSaving.ProgressBarValue = (doneCount * 1000) / Tot
                     ' Progress is scaled 0 to 1000 and "\ 10" turns it into a percent. With 3 of 4
                     ' files done the value is 750 and the label shows "75%".
                     dlgSaving.lblGuardando.Content = "Copiando archivos media... " & ((dlgSaving.ProgressBarValue \ 10).ToString) & "%"
@@ -445,7 +445,7 @@ Partial Public Class MainWindow
                         End If
                         ' The count advances for every media item, whether it was copied or
                         ' skipped.
-                        dione = dione + 1
+                        doneCount = doneCount + 1
                     Next
 
                     'Copie et enregistrement des fichiers vidéo
@@ -502,7 +502,7 @@ Partial Public Class MainWindow
                             destStream.Close()
                             sourceStream.Close()
                         End If
-                        dione = dione + 1
+                        doneCount = doneCount + 1
                     Next
                 Next
             End If
