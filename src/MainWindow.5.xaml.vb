@@ -530,7 +530,7 @@ Partial Public Class MainWindow
     '       Selects the channel in the channel screen
     ' *************************************************************************************
     Private Sub canvasChannelList_MouseLeftButtonUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles canvasChannelList.MouseLeftButtonUp
-        Dim c2 As Integer
+        Dim clickedRow As Integer
         Dim pwm As Integer = 0
         Dim rgb As Integer = 0
         Dim rgbw As Integer = 0
@@ -539,27 +539,27 @@ Partial Public Class MainWindow
         ' Rows start 35 px below the top of the list and are mChannelHeight tall. With a height of
         ' 20, a click at Y 95 gives (95 - 35) / 20 = row 3. Rows are numbered across all types in
         ' the order PWM, RGB, RGBW, OUT.
-        c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
+        clickedRow = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
         ' Clicks above the first row or below the last give -1. The top 28 px hold the media row
         ' when a video or audio is attached (Length = 2). A click there leaves the selection as it
         ' was.
-        If (c2 < 0) Then
+        If (clickedRow < 0) Then
             'do nothing
-            c2 = -1
-        ElseIf (c2 > prog(prog.currSequence).getTotalChannels() - 1) Then
+            clickedRow = -1
+        ElseIf (clickedRow > prog(prog.currSequence).getTotalChannels() - 1) Then
             'do nothing
-            c2 = -1
+            clickedRow = -1
             'se esta accediendo al area de video/audio
         ElseIf (Math.Floor(e.GetPosition(canvasChannelList).Y) < 28 And (prog(prog.currSequence).videos.Length = 2 Or prog(prog.currSequence).audios.Length = 2)) Then
             'No se actualiza el canal
         Else
-            c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
-            If (c2 < 0) Then
-                c2 = 0
-            ElseIf (c2 > prog(prog.currSequence).getTotalChannels() - 1) Then
-                c2 = 0
+            clickedRow = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
+            If (clickedRow < 0) Then
+                clickedRow = 0
+            ElseIf (clickedRow > prog(prog.currSequence).getTotalChannels() - 1) Then
+                clickedRow = 0
             Else
-                prog.currChannel = c2
+                prog.currChannel = clickedRow
             End If
         End If
 
@@ -625,9 +625,9 @@ Partial Public Class MainWindow
 
         End If
 
-        ' The selection always ends up as c2. A click outside the rows sets it to -1, and
+        ' The selection always ends up as clickedRow. A click outside the rows sets it to -1, and
         ' refreshChannel then shows the no-channel caption and an empty graph.
-        prog.currChannel = c2
+        prog.currChannel = clickedRow
 
 
         Call refreshChannel()
@@ -646,7 +646,7 @@ Partial Public Class MainWindow
     '       Calls to modify the selected channel on the channel list tab
     ' *************************************************************************************
     Private Sub canvasChannelList_MouseRightButtonUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles canvasChannelList.MouseRightButtonUp
-        Dim c2 As Integer
+        Dim clickedRow As Integer
 
         'Se esta accediendo al area de video/audio
         If (Math.Floor(e.GetPosition(canvasChannelList).Y) < 28 And (prog(prog.currSequence).videos.Length = 2 Or prog(prog.currSequence).audios.Length = 2)) Then
@@ -655,16 +655,16 @@ Partial Public Class MainWindow
             Call cmdModifyMEIDA()
         Else
             'Se accede a los canales de pwm,rgb...
-            c2 = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
+            clickedRow = Math.Floor((e.GetPosition(canvasChannelList).Y - 35) / mChannelHeight)
             ' Rows out of range leave the current selection unchanged and open no dialog.
-            If (c2 < 0) Then
+            If (clickedRow < 0) Then
                 'do nothing
-                c2 = 0
-            ElseIf (c2 > prog(prog.currSequence).getTotalChannels() - 1) Then
-                c2 = 0
+                clickedRow = 0
+            ElseIf (clickedRow > prog(prog.currSequence).getTotalChannels() - 1) Then
+                clickedRow = 0
                 'do nothing
             Else
-                prog.currChannel = c2
+                prog.currChannel = clickedRow
                 lblChannelCaption.Content = e.GetPosition(Me.canvasChannelList).ToString & "::" & prog.currChannel.ToString
                 Call ChannelList_Modify()
             End If
