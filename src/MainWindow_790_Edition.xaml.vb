@@ -293,9 +293,8 @@ Partial Public Class MainWindow
         ' first call. For example, a base of 1000 at step 3 gives 1000 * 16 = 16000, and step 15
         ' gives 256 times the base.
         canvasChannelGraph.Width = CustomImageWidth * ((ZoomValue + 1) ^ 2)
-        ' Zoom In is enabled up to step 15 here, while ZoomIn_Click checks MAX_ZOOM, so the two
-        ' limits have to be kept in agreement.
-        If ZoomValue < 15 Then
+        ' Zoom In is enabled up to step MAX_ZOOM here, the same limit ZoomIn_Click checks.
+        If ZoomValue < MAX_ZOOM Then
             ZoomIn.IsEnabled = True
         Else
             ZoomIn.IsEnabled = False
