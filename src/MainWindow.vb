@@ -601,7 +601,7 @@ Partial Public Class MainWindow
                         ' The white part uses Value(3) / 0.394 as the grey level, so 100 becomes
                         ' 253.8 (254) and 50 becomes 126.9 (127). CByte throws if the result
                         ' rounds past 255.
-                        gradientRgbwChannelW(i).GradientStops.Add(New GradientStop(System.Windows.Media.Color.FromRgb(CByte(CByte(CDbl(prog(prog.currSequence).rgbwChannels(i).Points(j).Value(3)) / 0.394)), CByte(CByte(CDbl(prog(prog.currSequence).rgbwChannels(i).Points(j).Value(3)) / 0.394)), CByte(CByte(CDbl(prog(prog.currSequence).rgbwChannels(i).Points(j).Value(3)) / 0.394))), prog(prog.currSequence).rgbwChannels(i).Points(j).Decimas / duracao))
+                        gradientRgbwChannelW(i).GradientStops.Add(New GradientStop(System.Windows.Media.Color.FromRgb(CByte(CDbl(prog(prog.currSequence).rgbwChannels(i).Points(j).Value(3)) / 0.394), CByte(CDbl(prog(prog.currSequence).rgbwChannels(i).Points(j).Value(3)) / 0.394), CByte(CDbl(prog(prog.currSequence).rgbwChannels(i).Points(j).Value(3)) / 0.394)), prog(prog.currSequence).rgbwChannels(i).Points(j).Decimas / duracao))
                     End If
                 Next
 
@@ -663,7 +663,7 @@ Partial Public Class MainWindow
                 Dim GrayScale As Byte
                 valorAtualW = prog(prog.currSequence).rgbwChannels(i).getValueAtTenth(sliderTime.Value)
                 ' The indicator uses the same scaling as the white gradient above.
-                GrayScale = CByte(CByte(CDbl(valorAtualW(3)) / 0.394))
+                GrayScale = CByte(CDbl(valorAtualW(3)) / 0.394)
                 rctRgbwValueIndicatorW(i).Fill = New SolidColorBrush(System.Windows.Media.Color.FromRgb(GrayScale, GrayScale, GrayScale))
 
                 rctRgbwValueIndicatorW(i).SetValue(Canvas.LeftProperty, sliderTime.Margin.Left - 10)
