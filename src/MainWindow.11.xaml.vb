@@ -385,9 +385,9 @@ Partial Public Class MainWindow
                     'Copie et enregistrement des fichiers audio
                     For i = 0 To prog(seq).audios.Length - 2
                         'Preparer les paramàtres
-                        Dim path1 As String = prog(seq).audios(i).FileName
-                        Dim name As String = System.IO.Path.GetFileName(path1)
-                        Dim path3 = System.IO.Path.GetDirectoryName(path2) & "\" & name
+                        Dim sourcePath As String = prog(seq).audios(i).FileName
+                        Dim name As String = System.IO.Path.GetFileName(sourcePath)
+                        Dim destPath = System.IO.Path.GetDirectoryName(path2) & "\" & name
                         Dim name1 = prog(seq).audios(i).Name
                         Dim seq1 As String = seq.ToString
                         Dim Type As String = "Audio"
@@ -401,7 +401,7 @@ Partial Public Class MainWindow
                         sql.Parameters.AddWithValue("@idSeq", seq1)
                         sql.Parameters.AddWithValue("@Name", name1)
                         sql.Parameters.AddWithValue("@FileName", name)
-                        sql.Parameters.AddWithValue("@File", path3)
+                        sql.Parameters.AddWithValue("@File", destPath)
                         sql.Parameters.AddWithValue("@TipoMedia", Type)
                         sql.Parameters.AddWithValue("@StartTime", time)
                         sql.ExecuteNonQuery()
@@ -409,11 +409,11 @@ Partial Public Class MainWindow
                         ' If the file is already at the destination (the same path in any letter
                         ' case, as Windows compares them), nothing is copied. Opening the
                         ' destination with FileMode.Create would truncate the very file being read.
-                        If String.Equals(path1, path3, StringComparison.OrdinalIgnoreCase) Then
+                        If String.Equals(sourcePath, destPath, StringComparison.OrdinalIgnoreCase) Then
                         Else
                             'Copier le fichier
-                            Dim sourceStream As New IO.FileStream(path1, IO.FileMode.Open, System.IO.FileAccess.Read)
-                            Dim destStream As New IO.FileStream(path3, IO.FileMode.Create)
+                            Dim sourceStream As New IO.FileStream(sourcePath, IO.FileMode.Open, System.IO.FileAccess.Read)
+                            Dim destStream As New IO.FileStream(destPath, IO.FileMode.Create)
 
                             Dim length As Long = sourceStream.Length
                             ' buffer(102400) holds 102401 bytes. Each read uses 102400 of them.
@@ -451,9 +451,9 @@ Partial Public Class MainWindow
                     'Copie et enregistrement des fichiers vidéo
                     For i = 0 To prog(seq).videos.Length - 2
                         'Preparer les paramètres
-                        Dim path1 As String = prog(seq).videos(i).FileName
-                        Dim name As String = System.IO.Path.GetFileName(path1)
-                        Dim path3 = System.IO.Path.GetDirectoryName(path2) & "\" & name
+                        Dim sourcePath As String = prog(seq).videos(i).FileName
+                        Dim name As String = System.IO.Path.GetFileName(sourcePath)
+                        Dim destPath = System.IO.Path.GetDirectoryName(path2) & "\" & name
                         Dim name1 = prog(seq).videos(i).Name
                         Dim seq1 As String = seq.ToString
                         Dim Type As String = "Video"
@@ -465,18 +465,18 @@ Partial Public Class MainWindow
                         sql.Parameters.AddWithValue("@idSeq", seq1)
                         sql.Parameters.AddWithValue("@Name", name1)
                         sql.Parameters.AddWithValue("@FileName", name)
-                        sql.Parameters.AddWithValue("@File", path3)
+                        sql.Parameters.AddWithValue("@File", destPath)
                         sql.Parameters.AddWithValue("@TipoMedia", Type)
                         sql.Parameters.AddWithValue("@StartTime", time)
                         sql.ExecuteNonQuery()
 
                         ' Same rule as for audio: a file already in the export folder is not
                         ' copied onto itself.
-                        If String.Equals(path1, path3, StringComparison.OrdinalIgnoreCase) Then
+                        If String.Equals(sourcePath, destPath, StringComparison.OrdinalIgnoreCase) Then
                         Else
                             'Copier le fichier
-                            Dim sourceStream As New IO.FileStream(path1, IO.FileMode.Open, System.IO.FileAccess.Read)
-                            Dim destStream As New IO.FileStream(path3, IO.FileMode.Create)
+                            Dim sourceStream As New IO.FileStream(sourcePath, IO.FileMode.Open, System.IO.FileAccess.Read)
+                            Dim destStream As New IO.FileStream(destPath, IO.FileMode.Create)
 
                             Dim length As Long = sourceStream.Length
                             Dim buffer(102400) As Byte
