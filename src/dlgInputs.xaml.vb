@@ -49,11 +49,11 @@ Public Class dlgInputs
     End Function
 
     ''' <summary>
-    ''' Index 0 of Actions and ActivateAtTenth goes to whatever controls arrive as comboFE and tpFE.
+    ''' Index 0 of Actions and ActivateAtTenth goes to whatever controls arrive as comboRE and tpRE.
     ''' SetChannels passes the rising-edge controls in that slot, so index 0 is the rising edge
     ''' here. That matches the order cmdOk_Click saves in.
     ''' </summary>
-    Private Sub setChannel(ByRef tb As TextBox, ByRef comboFE As ComboBox, ByRef comboRE As ComboBox, ByRef tpFE As Xceed.Wpf.Toolkit.TimePicker, ByRef tpRE As Xceed.Wpf.Toolkit.TimePicker, inputData As cInputChannel)
+    Private Sub setChannel(ByRef tb As TextBox, ByRef comboRE As ComboBox, ByRef comboFE As ComboBox, ByRef tpRE As Xceed.Wpf.Toolkit.TimePicker, ByRef tpFE As Xceed.Wpf.Toolkit.TimePicker, inputData As cInputChannel)
 
         Dim tempTime As New TiempoEnHMS
 
@@ -61,27 +61,27 @@ Public Class dlgInputs
         tb.Text = inputData.Name
         ' Each SelectedIndex assignment raises that combo's SelectionChanged handler. If both
         ' stored actions are 4 or 5, the second assignment forces the first combo back to 0.
-        comboFE.SelectedIndex = inputData.Actions(0)
-        comboRE.SelectedIndex = inputData.Actions(1)
+        comboRE.SelectedIndex = inputData.Actions(0)
+        comboFE.SelectedIndex = inputData.Actions(1)
 
         ' Times are loaded only after both combos are set. They are loaded only for an edge still
         ' at 4 once the handlers have run, because the handlers write "00:00:00" into the pickers
         ' while the combos change.
-        If comboFE.SelectedIndex = 4 Then
+        If comboRE.SelectedIndex = 4 Then
 
             tempTime = TenthsToTime(inputData.ActivateAtTenth(0))
 
             ' The date part is a constant; only the hours, minutes and seconds carry the stored
             ' value. A negative tenth count gives negative fields, and the constructor throws.
-            tpFE.Value = New DateTime(2016, 11, 22, tempTime.Horas, tempTime.minutos, tempTime.segundos)
+            tpRE.Value = New DateTime(2016, 11, 22, tempTime.Horas, tempTime.minutos, tempTime.segundos)
 
         End If
 
-        If comboRE.SelectedIndex = 4 Then
+        If comboFE.SelectedIndex = 4 Then
 
             tempTime = TenthsToTime(inputData.ActivateAtTenth(1))
 
-            tpRE.Value = New DateTime(2016, 11, 22, tempTime.Horas, tempTime.minutos, tempTime.segundos)
+            tpFE.Value = New DateTime(2016, 11, 22, tempTime.Horas, tempTime.minutos, tempTime.segundos)
 
         End If
 
@@ -90,7 +90,7 @@ Public Class dlgInputs
 
     ''' <summary>
     ''' lista needs at least eight channels, and lista(i) fills row i+1. The rising-edge controls go
-    ''' into setChannel's comboFE and tpFE parameters.
+    ''' into setChannel's comboRE and tpRE parameters.
     ''' </summary>
     Public Sub SetChannels(ByVal lista As cInputChannel())
 
