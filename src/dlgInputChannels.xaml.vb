@@ -52,7 +52,7 @@ Public Class dlgInputChannels
     ''' <summary>
     ''' Call this before the dialog is shown, because the pickers read it when they load.
     ''' </summary>
-    Public Sub GetMaxTenth(ByVal Maximum As Long)
+    Public Sub SetMaxTenth(ByVal Maximum As Long)
         Me.MaxTimeSecuence = Maximum
     End Sub
 
@@ -69,7 +69,7 @@ Public Class dlgInputChannels
     ''' <summary>
     ''' Call this before the dialog is shown. The Loaded and selection handlers index into mProg.
     ''' </summary>
-    Public Sub GetProgram(ByVal Prog As cProgram)
+    Public Sub SetProgram(ByVal Prog As cProgram)
         mProg = Prog
     End Sub
 
