@@ -177,15 +177,15 @@ Public Class dlgAddPWMPoint
     End Sub
 
     Private Sub TimePickerRGB_ValueChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles TimePickerRGB.ValueChanged
-        Dim Tenths As Integer
+        Dim Seconds As Integer
         ' A cleared picker is put back to LastTimeCaption, which Spinned updates. It starts as
         ' "00:00:00".
         If Not TimePickerRGB.Value.HasValue Then
             TimePickerRGB.Value = CDate(LastTimeCaption)
         End If
-        ' Despite its name, Tenths holds whole seconds here: a tick is 100 ns, so 10,000,000 ticks
+        ' Seconds holds whole seconds: a tick is 100 ns, so 10,000,000 ticks
         ' make one second.
-        Tenths = CInt(TimePickerRGB.Value.Value.Ticks / 10000000)
+        Seconds = CInt(TimePickerRGB.Value.Value.Ticks / 10000000)
         ' A negative shift is limited so the point cannot move before the previous point or before
         ' time zero. Example: time 00:01:00 (60 s) and previous point Decimas 450 (45 s) gives a
         ' limit of 60 - 46 = 14, so a shift of -20 becomes -14.
@@ -193,21 +193,21 @@ Public Class dlgAddPWMPoint
             ' Only these indexes use the previous point's time; every other index, including 0 and
             ' 255, is limited only by time zero.
             If (mPointIndex > 0 And mPointIndex < 255) Or ((mPointIndex > 255 And mPointIndex < 512)) Then
-                Dim PointTenths As Integer = CInt(pwmChannel.Points(mPointIndex - 1).Decimas / 10)
-                If Tenths = 0 Then
+                Dim PointSeconds As Integer = CInt(pwmChannel.Points(mPointIndex - 1).Decimas / 10)
+                If Seconds = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    Tenths = Tenths - (PointTenths + 1)
-                    If (SegundosAdesplazar.Value * -1) > Tenths Then
-                        SegundosAdesplazar.Value = Tenths * -1
+                    Seconds = Seconds - (PointSeconds + 1)
+                    If (SegundosAdesplazar.Value * -1) > Seconds Then
+                        SegundosAdesplazar.Value = Seconds * -1
                     End If
                 End If
             Else
-                If Tenths = 0 Then
+                If Seconds = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    If (SegundosAdesplazar.Value * -1) > Tenths Then
-                        SegundosAdesplazar.Value = (Tenths * -1)
+                    If (SegundosAdesplazar.Value * -1) > Seconds Then
+                        SegundosAdesplazar.Value = (Seconds * -1)
                     End If
                 End If
             End If
@@ -230,25 +230,25 @@ Public Class dlgAddPWMPoint
     ''' again, but that value passes the check, so it stops there.
     ''' </summary>
     Private Sub SegundosAdesplazar_ValueChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles SegundosAdesplazar.ValueChanged
-        Dim Tenths As Integer
-        Tenths = CInt(TimePickerRGB.Value.Value.Ticks / 10000000)
+        Dim Seconds As Integer
+        Seconds = CInt(TimePickerRGB.Value.Value.Ticks / 10000000)
         If SegundosAdesplazar.Value < 0 Then
             If (mPointIndex > 0 And mPointIndex < 255) Or ((mPointIndex > 255 And mPointIndex < 512)) Then
-                Dim PointTenths As Integer = CInt(pwmChannel.Points(mPointIndex - 1).Decimas / 10)
-                If Tenths = 0 Then
+                Dim PointSeconds As Integer = CInt(pwmChannel.Points(mPointIndex - 1).Decimas / 10)
+                If Seconds = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    Tenths = Tenths - (PointTenths + 1)
-                    If (SegundosAdesplazar.Value * -1) > Tenths Then
-                        SegundosAdesplazar.Value = Tenths * -1
+                    Seconds = Seconds - (PointSeconds + 1)
+                    If (SegundosAdesplazar.Value * -1) > Seconds Then
+                        SegundosAdesplazar.Value = Seconds * -1
                     End If
                 End If
             Else
-                If Tenths = 0 Then
+                If Seconds = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    If (SegundosAdesplazar.Value * -1) > Tenths Then
-                        SegundosAdesplazar.Value = (Tenths * -1)
+                    If (SegundosAdesplazar.Value * -1) > Seconds Then
+                        SegundosAdesplazar.Value = (Seconds * -1)
                     End If
                 End If
             End If
