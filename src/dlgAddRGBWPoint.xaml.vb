@@ -281,16 +281,16 @@ Public Class dlgAddRGBWPoint
         ' the previous point. Indexes 1 to 254 and 256 to 511 have a previous point at mPointIndex
         ' - 1. Indexes 0, 255 and 512 upwards are clamped against zero only.
         If SegundosAdesplazar.Value < 0 Then
-            Dim CurrentIndex As Integer
+            Dim PointSeconds As Integer
             If (mPointIndex > 0 And mPointIndex < 255) Or (mPointIndex > 255 And mPointIndex < 512) Then
                 ' Decimas is in tenths, so this is the previous point's time in seconds. For
                 ' example, a previous point at 900 tenths gives 90; with this point at 100 s the
                 ' limit is 100 - 91 = 9, so the shift is clamped to -9.
-                CurrentIndex = (Me.rgbwChannel.Points(mPointIndex - 1).Decimas) / 10
+                PointSeconds = (Me.rgbwChannel.Points(mPointIndex - 1).Decimas) / 10
                 If SecondsForTime = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    SecondsForTime -= (CurrentIndex + 1)
+                    SecondsForTime -= (PointSeconds + 1)
                     If SegundosAdesplazar.Value * -1 > SecondsForTime Then
                         SegundosAdesplazar.Value = SecondsForTime * -1
                     End If
@@ -346,13 +346,13 @@ Public Class dlgAddRGBWPoint
         ' this handler again, and the second pass already satisfies the clamp.
         Dim SecondsForTime As Integer = TimePickerRGBW.Value.Value.Ticks / 10000000.0
         If SegundosAdesplazar.Value < 0 Then
-            Dim CurrentIndex As Integer
+            Dim PointSeconds As Integer
             If (mPointIndex > 0 And mPointIndex < 255) Or (mPointIndex > 255 And mPointIndex < 512) Then
-                CurrentIndex = (Me.rgbwChannel.Points(mPointIndex - 1).Decimas) / 10
+                PointSeconds = (Me.rgbwChannel.Points(mPointIndex - 1).Decimas) / 10
                 If SecondsForTime = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    SecondsForTime -= (CurrentIndex + 1)
+                    SecondsForTime -= (PointSeconds + 1)
                     If SegundosAdesplazar.Value * -1 > SecondsForTime Then
                         SegundosAdesplazar.Value = SecondsForTime * -1
                     End If
