@@ -156,11 +156,11 @@ Partial Public Class dlgAddOutPoint
         If SegundosAdesplazar.Value < 0 Then
             ' Index 0, index 255 and indexes of 512 or more skip the previous-point limit.
             If (mPointIndex > 0 And mPointIndex < 255) Or (mPointIndex > 255 And mPointIndex < 512) Then
-                Dim iDecimas As Integer = CInt(outChannel.States(mPointIndex - 1).Decimas / 10)
+                Dim iSegundosPrevio As Integer = CInt(outChannel.States(mPointIndex - 1).Decimas / 10)
                 If iSegundos = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
-                    iSegundos -= (iDecimas + 1)
+                    iSegundos -= (iSegundosPrevio + 1)
                     If SegundosAdesplazar.Value * -1 > iSegundos Then SegundosAdesplazar.Value = iSegundos * -1
                 End If
             Else
@@ -181,13 +181,13 @@ Partial Public Class dlgAddOutPoint
         Dim iSegundos As Integer = TimePickerOUT.Value.Value.Ticks / 10000000
         If SegundosAdesplazar.Value < 0 Then
             If (mPointIndex > 0 And mPointIndex < 255) Or (mPointIndex > 255 And mPointIndex < 512) Then
-                Dim iDecimas As Integer = CInt(outChannel.States(mPointIndex - 1).Decimas / 10)
+                Dim iSegundosPrevio As Integer = CInt(outChannel.States(mPointIndex - 1).Decimas / 10)
                 If iSegundos = 0 Then
                     SegundosAdesplazar.Value = 0
                 Else
                     ' Setting the value here raises this handler again, but the clamped value is
                     ' already in range, so it changes nothing more.
-                    iSegundos -= (iDecimas + 1)
+                    iSegundos -= (iSegundosPrevio + 1)
                     If SegundosAdesplazar.Value * -1 > iSegundos Then SegundosAdesplazar.Value = iSegundos * -1
                 End If
             Else
