@@ -240,12 +240,12 @@ Public Class dlgAddRGBPoint
             If (mPointIndex > 0 And mPointIndex < 255) Or (mPointIndex > 255 And mPointIndex < 512) Then
                 ' Needs rgbChannel set and the point at mPointIndex - 1 present. The Integer
                 ' assignment rounds tenths to seconds.
-                Dim tiempoAdesplazar As Integer = rgbChannel.Points(mPointIndex - 1).Decimas / 10
+                Dim tiempoPrevio As Integer = rgbChannel.Points(mPointIndex - 1).Decimas / 10
                 If tiempo = 0 Then
 
                     SegundosAdesplazar.Value = 0
                 Else
-                    tiempo = tiempo - (tiempoAdesplazar + 1)
+                    tiempo = tiempo - (tiempoPrevio + 1)
                     If (SegundosAdesplazar.Value * -1 > tiempo) Then
                         ' Writing the value raises SegundosAdesplazar_ValueChanged, which applies
                         ' the same clamp again and leaves the value unchanged.
@@ -291,12 +291,12 @@ Public Class dlgAddRGBPoint
         ' both copies in step.
         If (SegundosAdesplazar.Value < 0) Then
             If (mPointIndex > 0 And mPointIndex < 255) Or (mPointIndex > 255 And mPointIndex < 512) Then
-                Dim tiempoAdesplazar As Integer = rgbChannel.Points(mPointIndex - 1).Decimas / 10
+                Dim tiempoPrevio As Integer = rgbChannel.Points(mPointIndex - 1).Decimas / 10
                 If tiempo = 0 Then
 
                     SegundosAdesplazar.Value = 0
                 Else
-                    tiempo = tiempo - (tiempoAdesplazar + 1)
+                    tiempo = tiempo - (tiempoPrevio + 1)
                     If (SegundosAdesplazar.Value * -1 > tiempo) Then
                         SegundosAdesplazar.Value = tiempo * -1
                     End If
