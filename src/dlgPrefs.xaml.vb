@@ -28,10 +28,10 @@ Public Class dlgPrefs
             Return mCyclicDelayTenths
         End Get
         Set(ByVal value As Int64)
-            Dim TimePIf As TiempoEnHMS = TenthsToTime(value)
+            Dim DelayTime As TiempoEnHMS = TenthsToTime(value)
             ' The value must stay below 864000 tenths (24 h), or the Date constructor throws. Only
             ' the time of day matters here. The backing field is set only by ValueChanged.
-            TimePickerDelayCiclic.Value = New Date(2016, 11, 22, TimePIf.Horas, TimePIf.minutos, TimePIf.segundos)
+            TimePickerDelayCiclic.Value = New Date(2016, 11, 22, DelayTime.Horas, DelayTime.minutos, DelayTime.segundos)
         End Set
     End Property
     Property Hour() As String
