@@ -37,7 +37,7 @@ Public Class dlgClonarCanal
         Me.Close()
     End Sub
 
-    Private Sub ExportarProyecto_KeyDown(sender As Object, e As KeyEventArgs) Handles ClonarCanal.KeyDown
+    Private Sub ClonarCanal_KeyDown(sender As Object, e As KeyEventArgs) Handles ClonarCanal.KeyDown
         If e.Key = Key.Escape Then Me.Close()
     End Sub
 
