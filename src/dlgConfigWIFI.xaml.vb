@@ -109,8 +109,7 @@ Partial Public Class dlgConfigWIFI
                 lstChannels.SelectedIndex = 0
                 ' j counts from i, so j + i is the line break, and parsing resumes there. The loop
                 ' ends when no "SSID" is left or 20 characters or fewer remain.
-                Dim SUSTITUTO As String = TXTFROMBAT.Substring(j + i, TXTFROMBAT.Length - (j + i))
-                TXTFROMBAT = SUSTITUTO
+                TXTFROMBAT = TXTFROMBAT.Substring(j + i, TXTFROMBAT.Length - (j + i))
             Else
                 TXTFROMBAT = ""
             End If
