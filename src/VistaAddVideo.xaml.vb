@@ -56,7 +56,7 @@ Public Class dlgAddMedia
                 If IsVideoFile Then
                     media = New cVideo("", aux_dialog.FileName, 0)
                     ' media and mediaVideo refer to the same object.
-                    mediaVideo = CType(media, cVideo)
+                    mediaVideo = media
                 ElseIf IsAudioFile Then
                     mediaAudio = New cAudio("", aux_dialog.FileName, 0)
                 End If
@@ -136,7 +136,7 @@ Public Class dlgAddMedia
             IsMediaType()
             If IsVideoFile Then
                 media = New cVideo("", aux_dialog.FileName, 0)
-                mediaVideo = CType(media, cVideo)
+                mediaVideo = media
             ElseIf IsAudioFile Then
                 mediaAudio = New cAudio("", aux_dialog.FileName, 0)
             End If
