@@ -43,7 +43,7 @@ Public Class dlgPrefs
         End Set
     End Property
     Private Sub TimePickerDelayCiclic_Spinned(sender As Object, e As Xceed.Wpf.Toolkit.SpinEventArgs) Handles TimePickerDelayCiclic.Spinned
-        LastTimeCaption = CType(TimePickerDelayCiclic.Value.Value, String)
+        LastTimeCaption = TimePickerDelayCiclic.Value.Value
     End Sub
 
     Private Sub TimePickerDelayCiclic_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object)) Handles TimePickerDelayCiclic.ValueChanged
