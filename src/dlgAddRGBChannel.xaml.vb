@@ -49,88 +49,88 @@ Public Class dlgAddRGBChannel
         ' 4. For example, channel 3 gives k = 8 for red, 9 for green and 10 for blue. Only the low
         ' eight bits of k are drawn.
         Dim k As Integer = Convert.ToInt32(lstChannels.SelectedValue - 1) * 4
-        Dim bR As New Image
-        Dim bG As New Image
-        Dim bB As New Image
-        Dim bW As New Image
-        Dim rR As New Image
-        Dim rG As New Image
-        Dim rB As New Image
-        Dim rW As New Image
+        Dim image1 As New Image
+        Dim image2 As New Image
+        Dim image3 As New Image
+        Dim image4 As New Image
+        Dim image5 As New Image
+        Dim image6 As New Image
+        Dim image7 As New Image
+        Dim image8 As New Image
         For j = 0 To 2
             If j = 0 Then
-                bR = Switch1R
-                bG = Switch2R
-                bB = Switch3R
-                bW = Switch4R
-                rR = Switch5R
-                rG = Switch6R
-                rB = Switch7R
-                rW = Switch8R
+                image1 = Switch1R
+                image2 = Switch2R
+                image3 = Switch3R
+                image4 = Switch4R
+                image5 = Switch5R
+                image6 = Switch6R
+                image7 = Switch7R
+                image8 = Switch8R
             ElseIf j = 1 Then
                 ' Green's address is one above red's.
                 k += 1
-                bR = Switch1G
-                bG = Switch2G
-                bB = Switch3G
-                bW = Switch4G
-                rR = Switch5G
-                rG = Switch6G
-                rB = Switch7G
-                rW = Switch8G
+                image1 = Switch1G
+                image2 = Switch2G
+                image3 = Switch3G
+                image4 = Switch4G
+                image5 = Switch5G
+                image6 = Switch6G
+                image7 = Switch7G
+                image8 = Switch8G
             ElseIf j = 2 Then
                 ' Blue's address is one above green's.
                 k += 1
-                bR = Switch1B
-                bG = Switch2B
-                bB = Switch3B
-                bW = Switch4B
-                rR = Switch5B
-                rG = Switch6B
-                rB = Switch7B
-                rW = Switch8B
+                image1 = Switch1B
+                image2 = Switch2B
+                image3 = Switch3B
+                image4 = Switch4B
+                image5 = Switch5B
+                image6 = Switch6B
+                image7 = Switch7B
+                image8 = Switch8B
             End If
             ' Switch 1 shows bit 0 (value 1) and switch 8 shows bit 7 (value 128). With k = 9,
             ' switches 1 and 4 show on.
             If (k And 1) = 1 Then
-                bR.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image1.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                bR.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image1.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 2) = 2 Then
-                bG.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image2.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                bG.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image2.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 4) = 4 Then
-                bB.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image3.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                bB.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image3.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 8) = 8 Then
-                bW.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image4.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                bW.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image4.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 16) = 16 Then
-                rR.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image5.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                rR.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image5.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 32) = 32 Then
-                rG.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image6.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                rG.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image6.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 64) = 64 Then
-                rB.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image7.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                rB.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image7.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
             If (k And 128) = 128 Then
-                rW.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
+                image8.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchon.png", UriKind.RelativeOrAbsolute)).Stream)
             Else
-                rW.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
+                image8.Source = BitmapFrame.Create(Application.GetResourceStream(New Uri("Icons/switchoff.png", UriKind.RelativeOrAbsolute)).Stream)
             End If
         Next
     End Sub
