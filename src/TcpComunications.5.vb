@@ -15,7 +15,7 @@ Partial Public Class TcpComunications
         ThreadRunning = True
         ' Counts resends after a reply that was not the acknowledgement. It is Static, so it lives
         ' across calls and must be reset before returning.
-        Static n400S As Int16 = 0
+        Static RetryCounter As Int16 = 0
 
         Dim CheckSum, UsediCheckSum, tmpByte As Byte
         Dim i, n As Integer
@@ -83,11 +83,11 @@ Partial Public Class TcpComunications
                     Else
                         ' Up to 3 resends, so at most 4 sends per call before the connection is
                         ' treated as lost.
-                        If n400S < 3 Then
-                            n400S = n400S + 1
+                        If RetryCounter < 3 Then
+                            RetryCounter = RetryCounter + 1
                             x = 0
                         Else
-                            n400S = 0
+                            RetryCounter = 0
                             x = 3
                         End If
                     End If
@@ -112,7 +112,7 @@ Partial Public Class TcpComunications
         ' Resets both statics. Without this x would stay 4 and every later call would skip the
         ' loop.
         x = 0
-        n400S = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
 
@@ -121,7 +121,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mSendColorDMX_NC(ByVal mChannel As Byte, ByVal color As Byte)
         ThreadRunning = True
-        Static n400S As Int16 = 0
+        Static RetryCounter As Int16 = 0
 
         Dim CheckSum, UsediCheckSum, tmpByte As Byte
         Dim i, n As Integer
@@ -176,11 +176,11 @@ Partial Public Class TcpComunications
                     If str.Substring(0, 12).Equals("#SCNC_DMX_OK") Then
                         x = 2
                     Else
-                        If n400S < 3 Then
-                            n400S = n400S + 1
+                        If RetryCounter < 3 Then
+                            RetryCounter = RetryCounter + 1
                             x = 0
                         Else
-                            n400S = 0
+                            RetryCounter = 0
                             x = 3
                         End If
                     End If
@@ -200,7 +200,7 @@ Partial Public Class TcpComunications
             End Select
         End While
         x = 0
-        n400S = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
     ''' <summary>
@@ -209,7 +209,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mSendStateOUT(ByVal mChannel As Byte, ByVal color As Byte)
         ThreadRunning = True
-        Static n400S As Int16 = 0
+        Static RetryCounter As Int16 = 0
 
         Dim CheckSum, UsediCheckSum, tmpByte As Byte
         Dim i As Integer, n As Integer
@@ -260,11 +260,11 @@ Partial Public Class TcpComunications
                     If str.Substring(0, 10).Equals("#SC_OUT_OK") Then
                         x = 2
                     Else
-                        If n400S < 3 Then
-                            n400S = n400S + 1
+                        If RetryCounter < 3 Then
+                            RetryCounter = RetryCounter + 1
                             x = 0
                         Else
-                            n400S = 0
+                            RetryCounter = 0
                             x = 3
                         End If
                     End If
@@ -283,7 +283,7 @@ Partial Public Class TcpComunications
             End Select
         End While
         x = 0
-        n400S = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
     ''' <summary>
@@ -292,7 +292,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mSendStateOUT_NC(ByVal mChannel As Byte, ByVal color As Byte)
         ThreadRunning = True
-        Static n400S As Int16 = 0
+        Static RetryCounter As Int16 = 0
 
         Dim CheckSum, UsediCheckSum, tmpByte As Byte
         Dim i, n As Integer
@@ -342,11 +342,11 @@ Partial Public Class TcpComunications
                     If str.Substring(0, 12).Equals("#SCNC_OUT_OK") Then
                         x = 2
                     Else
-                        If n400S < 3 Then
-                            n400S = n400S + 1
+                        If RetryCounter < 3 Then
+                            RetryCounter = RetryCounter + 1
                             x = 0
                         Else
-                            n400S = 0
+                            RetryCounter = 0
                             x = 3
                         End If
                     End If
@@ -365,7 +365,7 @@ Partial Public Class TcpComunications
             End Select
         End While
         x = 0
-        n400S = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
     ''' <summary>
@@ -374,7 +374,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mSendColorRGB(ByVal mChannel As Byte, ByVal colorR As Byte, ByVal colorG As Byte, ByVal colorB As Byte)
         ThreadRunning = True
-        Static n400S As Int16 = 0
+        Static RetryCounter As Int16 = 0
 
         Dim CheckSum, tmpByte As Byte
         Dim i As Integer, n As Integer
@@ -427,11 +427,11 @@ Partial Public Class TcpComunications
                     If str.Substring(0, 10).Equals("#SC_RGB_OK") Then
                         x = 2
                     Else
-                        If n400S < 3 Then
-                            n400S = n400S + 1
+                        If RetryCounter < 3 Then
+                            RetryCounter = RetryCounter + 1
                             x = 0
                         Else
-                            n400S = 0
+                            RetryCounter = 0
                             x = 3
                         End If
                     End If
@@ -451,7 +451,7 @@ Partial Public Class TcpComunications
         End While
         ' Resets the statics so the next call starts sending with a fresh resend count.
         x = 0
-        n400S = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
 #End Region
