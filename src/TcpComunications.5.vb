@@ -23,10 +23,10 @@ Partial Public Class TcpComunications
 
         ' Loop state: 0 send, 1 wait for reply, 2 done, 3 error, 4 leave. It is Static, so it
         ' keeps its value between calls on the same instance.
-        Static x As Object = 0
+        Static state As Object = 0
         n = 0
-        While x < 4
-            Select Case x
+        While state < 4
+            Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
                         UsediCheckSum = color
@@ -50,19 +50,19 @@ Partial Public Class TcpComunications
                         data(9) = CheckSum
                         Try
                             networkStream.Write(data, 0, data.Length)
-                            x = 1
+                            state = 1
                         Catch ex As Exception
-                            ' A failed write leaves x at 0, so the write is tried again at once.
+                            ' A failed write leaves state at 0, so the write is tried again at once.
                             ' The tenth failure goes to the error state.
                             n = n + 1
                             If n = 10 Then
                                 Console.WriteLine(ex)
-                                x = 3
+                                state = 3
                             End If
                         End Try
                     Else
                         ' When not connected nothing is sent; go straight to the error handling.
-                        x = 3
+                        state = 3
                     End If
                 Case 1 'receive...
                     ' VB takes the upper bound here, so the buffer holds ReceiveBufferSize + 1
@@ -72,30 +72,30 @@ Partial Public Class TcpComunications
                         networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
                     Catch ex As Exception
                         Console.WriteLine(ex)
-                        x = 3
+                        state = 3
                         Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     ' Only the first 10 characters count; anything after the acknowledgement in
                     ' the same read is ignored.
                     If str.Substring(0, 10).Equals("#SC_DMX_OK") Then
-                        x = 2
+                        state = 2
                     Else
                         ' Up to 3 resends, so at most 4 sends per call before the connection is
                         ' treated as lost.
                         If RetryCounter < 3 Then
                             RetryCounter = RetryCounter + 1
-                            x = 0
+                            state = 0
                         Else
                             RetryCounter = 0
-                            x = 3
+                            state = 3
                         End If
                     End If
                 Case 2 'sent succesfully / finish
-                    x = 4
+                    state = 4
                 Case 3 'error
                     mIsConnected = False
-                    x = 4
+                    state = 4
                     Try
                         ' Close can throw if the stream is already closed. That is only logged, so
                         ' the message box is still shown.
@@ -109,9 +109,9 @@ Partial Public Class TcpComunications
                 Case 4 'stop
             End Select
         End While
-        ' Resets both statics. Without this x would stay 4 and every later call would skip the
+        ' Resets both statics. Without this state would stay 4 and every later call would skip the
         ' loop.
-        x = 0
+        state = 0
         RetryCounter = 0
         ThreadRunning = False
     End Sub
@@ -127,10 +127,10 @@ Partial Public Class TcpComunications
         Dim i, n As Integer
 
 
-        Static x As Object = 0
+        Static state As Object = 0
         n = 0
-        While x < 4
-            Select Case x
+        While state < 4
+            Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
                         UsediCheckSum = color
@@ -151,16 +151,16 @@ Partial Public Class TcpComunications
                         data(11) = CheckSum
                         Try
                             networkStream.Write(data, 0, data.Length)
-                            x = 1
+                            state = 1
                         Catch ex As Exception
                             n = n + 1
                             If n = 10 Then
                                 Console.WriteLine(ex)
-                                x = 3
+                                state = 3
                             End If
                         End Try
                     Else
-                        x = 3
+                        state = 3
                     End If
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
@@ -168,28 +168,28 @@ Partial Public Class TcpComunications
                         networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
                     Catch ex As Exception
                         Console.WriteLine(ex)
-                        x = 3
+                        state = 3
                         Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     ' 12 characters, the full length of this acknowledgement.
                     If str.Substring(0, 12).Equals("#SCNC_DMX_OK") Then
-                        x = 2
+                        state = 2
                     Else
                         If RetryCounter < 3 Then
                             RetryCounter = RetryCounter + 1
-                            x = 0
+                            state = 0
                         Else
                             RetryCounter = 0
-                            x = 3
+                            state = 3
                         End If
                     End If
                 Case 2 'sent succesfully / finish
-                    x = 4
+                    state = 4
                 Case 3 'error
                     mIsConnected = False
 
-                    x = 4
+                    state = 4
                     Try
                         networkStream.Close()
                     Catch
@@ -199,7 +199,7 @@ Partial Public Class TcpComunications
                 Case 4 'stop
             End Select
         End While
-        x = 0
+        state = 0
         RetryCounter = 0
         ThreadRunning = False
     End Sub
@@ -215,11 +215,11 @@ Partial Public Class TcpComunications
         Dim i As Integer, n As Integer
 
 
-        Static x As Object = 0
+        Static state As Object = 0
         ' n starts at 0 on every call because it is not Static, so the ten-write limit applies per
         ' call here too.
-        While x < 4
-            Select Case x
+        While state < 4
+            Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
                         UsediCheckSum = color
@@ -236,16 +236,16 @@ Partial Public Class TcpComunications
                         data(9) = CheckSum
                         Try
                             networkStream.Write(data, 0, data.Length)
-                            x = 1
+                            state = 1
                         Catch ex As Exception
                             n = n + 1
                             If n = 10 Then
                                 Console.WriteLine(ex)
-                                x = 3
+                                state = 3
                             End If
                         End Try
                     Else
-                        x = 3
+                        state = 3
                     End If
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
@@ -253,26 +253,26 @@ Partial Public Class TcpComunications
                         networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
                     Catch ex As Exception
                         Console.WriteLine(ex)
-                        x = 3
+                        state = 3
                         Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     If str.Substring(0, 10).Equals("#SC_OUT_OK") Then
-                        x = 2
+                        state = 2
                     Else
                         If RetryCounter < 3 Then
                             RetryCounter = RetryCounter + 1
-                            x = 0
+                            state = 0
                         Else
                             RetryCounter = 0
-                            x = 3
+                            state = 3
                         End If
                     End If
                 Case 2 'sent succesfully / finish
-                    x = 4
+                    state = 4
                 Case 3 'error
                     mIsConnected = False
-                    x = 4
+                    state = 4
                     Try
                         networkStream.Close()
                     Catch
@@ -282,7 +282,7 @@ Partial Public Class TcpComunications
                 Case 4 'stop
             End Select
         End While
-        x = 0
+        state = 0
         RetryCounter = 0
         ThreadRunning = False
     End Sub
@@ -298,10 +298,10 @@ Partial Public Class TcpComunications
         Dim i, n As Integer
 
 
-        Static x As Object = 0
+        Static state As Object = 0
         n = 0
-        While x < 4
-            Select Case x
+        While state < 4
+            Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
                         UsediCheckSum = color
@@ -318,16 +318,16 @@ Partial Public Class TcpComunications
                         data(11) = CheckSum
                         Try
                             networkStream.Write(data, 0, data.Length)
-                            x = 1
+                            state = 1
                         Catch ex As Exception
                             n = n + 1
                             If n = 10 Then
                                 Console.WriteLine(ex)
-                                x = 3
+                                state = 3
                             End If
                         End Try
                     Else
-                        x = 3
+                        state = 3
                     End If
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
@@ -335,26 +335,26 @@ Partial Public Class TcpComunications
                         networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
                     Catch ex As Exception
                         Console.WriteLine(ex)
-                        x = 3
+                        state = 3
                         Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     If str.Substring(0, 12).Equals("#SCNC_OUT_OK") Then
-                        x = 2
+                        state = 2
                     Else
                         If RetryCounter < 3 Then
                             RetryCounter = RetryCounter + 1
-                            x = 0
+                            state = 0
                         Else
                             RetryCounter = 0
-                            x = 3
+                            state = 3
                         End If
                     End If
                 Case 2 'sent succesfully / finish
-                    x = 4
+                    state = 4
                 Case 3 'error
                     mIsConnected = False
-                    x = 4
+                    state = 4
                     Try
                         networkStream.Close()
                     Catch
@@ -364,7 +364,7 @@ Partial Public Class TcpComunications
                 Case 4 'stop
             End Select
         End While
-        x = 0
+        state = 0
         RetryCounter = 0
         ThreadRunning = False
     End Sub
@@ -380,10 +380,10 @@ Partial Public Class TcpComunications
         Dim i As Integer, n As Integer
 
 
-        Static x As Object = 0
+        Static state As Object = 0
         n = 0
-        While x < 4
-            Select Case x
+        While state < 4
+            Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
                         Dim data As Byte() = System.Text.Encoding.ASCII.GetBytes("*SC_RGB")
@@ -402,16 +402,16 @@ Partial Public Class TcpComunications
                         data(11) = CheckSum
                         Try
                             networkStream.Write(data, 0, data.Length)
-                            x = 1
+                            state = 1
                         Catch ex As Exception
                             n = n + 1
                             If n = 10 Then
                                 Console.WriteLine(ex)
-                                x = 3
+                                state = 3
                             End If
                         End Try
                     Else
-                        x = 3
+                        state = 3
                     End If
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
@@ -419,27 +419,27 @@ Partial Public Class TcpComunications
                         networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
                     Catch ex As Exception
                         Console.WriteLine(ex)
-                        x = 3
+                        state = 3
                         Exit Select
                     End Try
                     Dim str As [String] = Encoding.ASCII.GetString(data2)
                     ' The reply must start with "#SC_RGB_OK"; later characters are ignored.
                     If str.Substring(0, 10).Equals("#SC_RGB_OK") Then
-                        x = 2
+                        state = 2
                     Else
                         If RetryCounter < 3 Then
                             RetryCounter = RetryCounter + 1
-                            x = 0
+                            state = 0
                         Else
                             RetryCounter = 0
-                            x = 3
+                            state = 3
                         End If
                     End If
                 Case 2 'sent succesfully / finish
-                    x = 4
+                    state = 4
                 Case 3 'error
                     mIsConnected = False
-                    x = 4
+                    state = 4
                     Try
                         networkStream.Close()
                     Catch
@@ -450,7 +450,7 @@ Partial Public Class TcpComunications
             End Select
         End While
         ' Resets the statics so the next call starts sending with a fresh resend count.
-        x = 0
+        state = 0
         RetryCounter = 0
         ThreadRunning = False
     End Sub
