@@ -17,7 +17,7 @@ Partial Public Class TcpComunications
         ' across calls and must be reset before returning.
         Static RetryCounter As Int16 = 0
 
-        Dim CheckSum, UsediCheckSum, tmpByte As Byte
+        Dim CheckSum, tmpByte As Byte
         Dim i, n As Integer
 
 
@@ -29,7 +29,6 @@ Partial Public Class TcpComunications
             Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
-                        UsediCheckSum = color
                         Dim data As Byte() = New Byte(10) {}
                         ' GetBytes replaces the array above, so the frame length comes from the
                         ' ReDim below, not from that allocation.
@@ -38,7 +37,7 @@ Partial Public Class TcpComunications
                         ' then two zero bytes.
                         ReDim Preserve data(11)
                         data(7) = mChannel
-                        data(8) = UsediCheckSum
+                        data(8) = color
                         tmpByte = data(0)
                         ' This XORs bytes 0 to 9, but byte 9 is still zero here, so the checksum
                         ' covers bytes 0 to 8. Example for channel 1 and value 255: the command
@@ -123,7 +122,7 @@ Partial Public Class TcpComunications
         ThreadRunning = True
         Static RetryCounter As Int16 = 0
 
-        Dim CheckSum, UsediCheckSum, tmpByte As Byte
+        Dim CheckSum, tmpByte As Byte
         Dim i, n As Integer
 
 
@@ -133,14 +132,13 @@ Partial Public Class TcpComunications
             Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
-                        UsediCheckSum = color
                         Dim data As Byte() = New Byte(12) {}
                         data = System.Text.Encoding.ASCII.GetBytes("*SCNC_DMX")
                         ' The frame is 14 bytes: 9 command bytes, channel at 9, value at 10,
                         ' checksum at 11, zeros at 12 and 13.
                         ReDim Preserve data(13)
                         data(9) = mChannel
-                        data(10) = UsediCheckSum
+                        data(10) = color
                         tmpByte = data(0)
                         ' The loop reaches index 11, which is still zero, so the checksum covers
                         ' bytes 0 to 10.
@@ -211,7 +209,7 @@ Partial Public Class TcpComunications
         ThreadRunning = True
         Static RetryCounter As Int16 = 0
 
-        Dim CheckSum, UsediCheckSum, tmpByte As Byte
+        Dim CheckSum, tmpByte As Byte
         Dim i As Integer, n As Integer
 
 
@@ -222,12 +220,11 @@ Partial Public Class TcpComunications
             Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
-                        UsediCheckSum = color
                         Dim data As Byte() = New Byte(10) {}
                         data = System.Text.Encoding.ASCII.GetBytes("*SC_OUT")
                         ReDim Preserve data(11)
                         data(7) = mChannel
-                        data(8) = UsediCheckSum
+                        data(8) = color
                         tmpByte = data(0)
                         For i = 1 To data.Length - 3
                             CheckSum = tmpByte Xor data(i)
@@ -294,7 +291,7 @@ Partial Public Class TcpComunications
         ThreadRunning = True
         Static RetryCounter As Int16 = 0
 
-        Dim CheckSum, UsediCheckSum, tmpByte As Byte
+        Dim CheckSum, tmpByte As Byte
         Dim i, n As Integer
 
 
@@ -304,12 +301,11 @@ Partial Public Class TcpComunications
             Select Case state
                 Case 0 'send..
                     If tcpClient.Connected Then
-                        UsediCheckSum = color
                         Dim data As Byte() = New Byte(12) {}
                         data = System.Text.Encoding.ASCII.GetBytes("*SCNC_OUT")
                         ReDim Preserve data(13)
                         data(9) = mChannel
-                        data(10) = UsediCheckSum
+                        data(10) = color
                         tmpByte = data(0)
                         For i = 1 To data.Length - 3
                             CheckSum = tmpByte Xor data(i)
