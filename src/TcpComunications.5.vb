@@ -68,7 +68,7 @@ Partial Public Class TcpComunications
                     ' bytes and the last one stays zero after the read.
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
                     Try
-                        networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
+                        networkStream.Read(data2, 0, tcpClient.ReceiveBufferSize)
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         state = 3
@@ -163,7 +163,7 @@ Partial Public Class TcpComunications
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
                     Try
-                        networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
+                        networkStream.Read(data2, 0, tcpClient.ReceiveBufferSize)
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         state = 3
@@ -247,7 +247,7 @@ Partial Public Class TcpComunications
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
                     Try
-                        networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
+                        networkStream.Read(data2, 0, tcpClient.ReceiveBufferSize)
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         state = 3
@@ -328,7 +328,7 @@ Partial Public Class TcpComunications
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
                     Try
-                        networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
+                        networkStream.Read(data2, 0, tcpClient.ReceiveBufferSize)
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         state = 3
@@ -412,7 +412,7 @@ Partial Public Class TcpComunications
                 Case 1 'receive...
                     Dim data2 As Byte() = New Byte(tcpClient.ReceiveBufferSize) {}
                     Try
-                        networkStream.Read(data2, 0, CInt(tcpClient.ReceiveBufferSize))
+                        networkStream.Read(data2, 0, tcpClient.ReceiveBufferSize)
                     Catch ex As Exception
                         Console.WriteLine(ex)
                         state = 3
