@@ -17,7 +17,7 @@ Partial Public Class TcpComunications
         ' Static locals keep their value between calls on this instance. Both are set back to 0 at
         ' the end, so every call starts at state 0 with no resends counted. States: 0 send, 1 wait
         ' for reply, 2 acknowledged, 3 connection lost, 4 leave the loop.
-        Static transmitState As Short = 0
+        Static RetryCounter As Short = 0
         Static stateConnection = 0
         Dim retryCount As Integer = 0
 
@@ -89,11 +89,11 @@ Partial Public Class TcpComunications
                     Else
                         ' A reply that does not match resends the same frame. After 3 resends (4
                         ' sends in all), the connection is treated as lost.
-                        If transmitState < 3 Then
-                            transmitState += 1S
+                        If RetryCounter < 3 Then
+                            RetryCounter += 1S
                             stateConnection = 0
                         Else
-                            transmitState = 0S
+                            RetryCounter = 0S
                             stateConnection = 3
                         End If
                     End If
@@ -125,7 +125,7 @@ Partial Public Class TcpComunications
         ' The reset runs only when the loop ends normally. If an exception leaves the call early,
         ' the static state carries over into the next call.
         stateConnection = 0
-        transmitState = 0S
+        RetryCounter = 0S
         ThreadRunning = False
     End Sub
 
@@ -135,7 +135,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mSendColorRGBW(ByVal mChannel As Byte, ByVal colorR As Byte, ByVal colorG As Byte, ByVal colorB As Byte, ByVal colorW As Decimal)
         ThreadRunning = True
-        Static transmitState As Short = 0
+        Static RetryCounter As Short = 0
         Static stateConnection = 0
 
         Dim hexvals(2) As Byte '3 bytes for color
@@ -209,11 +209,11 @@ Partial Public Class TcpComunications
                     If ReceivedString.Substring(0, 11).Equals("#SC_RGBW_OK") Then
                         stateConnection = 2
                     Else
-                        If transmitState < 3 Then
-                            transmitState += 1S
+                        If RetryCounter < 3 Then
+                            RetryCounter += 1S
                             stateConnection = 0
                         Else
-                            transmitState = 0S
+                            RetryCounter = 0S
                             stateConnection = 3
                         End If
                     End If
@@ -240,7 +240,7 @@ Partial Public Class TcpComunications
         End While
 
         stateConnection = 0
-        transmitState = 0S
+        RetryCounter = 0S
         ThreadRunning = False
     End Sub
 
@@ -249,7 +249,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mSendColorRGBW_NC(ByVal mChannel As Byte, ByVal colorR As Byte, ByVal colorG As Byte, ByVal colorB As Byte, ByVal colorW As Decimal)
         ThreadRunning = True
-        Static transmitState As Short = 0
+        Static RetryCounter As Short = 0
         Static stateConnection = 0
 
         Dim hexvals(2) As Byte '3 bytes for color
@@ -319,11 +319,11 @@ Partial Public Class TcpComunications
                     If ReceivedString.Substring(0, 13).Equals("#SCNC_RGBW_OK") Then
                         stateConnection = 2
                     Else
-                        If transmitState < 3 Then
-                            transmitState += 1S
+                        If RetryCounter < 3 Then
+                            RetryCounter += 1S
                             stateConnection = 0
                         Else
-                            transmitState = 0S
+                            RetryCounter = 0S
                             stateConnection = 3
                         End If
                     End If
@@ -348,7 +348,7 @@ Partial Public Class TcpComunications
         End While
 
         stateConnection = 0
-        transmitState = 0S
+        RetryCounter = 0S
         ThreadRunning = False
     End Sub
 
@@ -362,7 +362,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mShowTenth(ByVal Tenth As Long)
         ThreadRunning = True
-        Static transmitState As Byte = 0
+        Static RetryCounter As Byte = 0
         Static stateConnection = 0
 
         Dim hexvals(3) As Byte '4 bytes for Tenth
@@ -427,12 +427,12 @@ Partial Public Class TcpComunications
                     If ReceivedString.Substring(0, 11).Equals("#S_TENTH_OK") Then
                         stateConnection = 2
                     Else
-                        ' transmitState is a Byte here. It never passes 3, so it cannot overflow.
-                        If transmitState < 3 Then
-                            transmitState += 1
+                        ' RetryCounter is a Byte here. It never passes 3, so it cannot overflow.
+                        If RetryCounter < 3 Then
+                            RetryCounter += 1
                             stateConnection = 0
                         Else
-                            transmitState = 0
+                            RetryCounter = 0
                             stateConnection = 3
                         End If
                     End If
@@ -457,7 +457,7 @@ Partial Public Class TcpComunications
         End While
 
         stateConnection = 0
-        transmitState = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
 
@@ -467,7 +467,7 @@ Partial Public Class TcpComunications
     ''' </summary>
     Private Sub mPlayFromTenth(ByVal Tenth As Long)
         ThreadRunning = True
-        Static transmitState As Byte = 0
+        Static RetryCounter As Byte = 0
         Static stateConnection = 0
 
         Dim hexvals(3) As Byte '4 bytes for Tenth
@@ -528,11 +528,11 @@ Partial Public Class TcpComunications
                     If ReceivedString.Substring(0, 11).Equals("#R_TENTH_OK") Then
                         stateConnection = 2
                     Else
-                        If transmitState < 3 Then
-                            transmitState += 1
+                        If RetryCounter < 3 Then
+                            RetryCounter += 1
                             stateConnection = 0
                         Else
-                            transmitState = 0
+                            RetryCounter = 0
                             stateConnection = 3
                         End If
                     End If
@@ -558,7 +558,7 @@ Partial Public Class TcpComunications
 
         ' The statics are reset so the next playback request starts with a fresh send.
         stateConnection = 0
-        transmitState = 0
+        RetryCounter = 0
         ThreadRunning = False
     End Sub
 
