@@ -365,7 +365,6 @@ Partial Public Class TcpComunications
         Static RetryCounter As Byte = 0
         Static stateConnection = 0
 
-        Dim hexvals(3) As Byte '4 bytes for Tenth
         Dim counter As Integer = 0
 
         While (stateConnection < 4)
@@ -470,7 +469,6 @@ Partial Public Class TcpComunications
         Static RetryCounter As Byte = 0
         Static stateConnection = 0
 
-        Dim hexvals(3) As Byte '4 bytes for Tenth
         Dim counter As Integer = 0
 
         While (stateConnection < 4)
