@@ -351,8 +351,7 @@ Partial Public Class TcpComunications
                         ' goes in index 11, and index 12 stays 0 as the last byte on the wire.
                         For k = 1 To sendBytes.Length - 3
 
-                            Dim output1 As Byte = CType((checksum1 Xor sendBytes(k)), Byte)
-                            checksum1 = output1
+                            checksum1 = checksum1 Xor sendBytes(k)
                         Next
                         sendBytes(11) = checksum1
                         Try
@@ -451,8 +450,7 @@ Partial Public Class TcpComunications
                         ' XOR of bytes 0 to 12, stored in index 13.
                         For k = 1 To sendBytes.Length - 3
 
-                            Dim output1 As Byte = CType((checksum1 Xor sendBytes(k)), Byte)
-                            checksum1 = output1
+                            checksum1 = checksum1 Xor sendBytes(k)
                         Next
                         sendBytes(13) = checksum1
                         Try
