@@ -345,7 +345,7 @@ Partial Public Class TcpComunications
                     Dim red As String
                     Dim green As String
                     Dim blue As String
-                    Dim write As String
+                    Dim white As String
                     Dim calRed As String
                     Dim calGreen As String
                     Dim calBlue As String
@@ -359,13 +359,13 @@ Partial Public Class TcpComunications
                         green = prog(i).rgbwChannels(j).Points(k).Value(1).ToString()
                         blue = prog(i).rgbwChannels(j).Points(k).Value(2).ToString()
                         ' RGBW points need a fourth Value entry, which is stored in column W.
-                        write = prog(i).rgbwChannels(j).Points(k).Value(3).ToString()
+                        white = prog(i).rgbwChannels(j).Points(k).Value(3).ToString()
                         calRed = prog(i).rgbwChannels(j).Points(k).CalRED.ToString()
                         calGreen = prog(i).rgbwChannels(j).Points(k).CalGREEN.ToString()
                         calBlue = prog(i).rgbwChannels(j).Points(k).CalBLUE.ToString()
 
                         cmdPointer.CommandText = "INSERT INTO RGBWPoints(idChannel, Decima, R, G, B, W,Notas, AjusteROJO, AjusteVERDE, AjusteAZUL) 
-                     VALUES (" & id & "," & decima & ",'" & red & "','" & green & "','" & blue & "','" & write & "',@notas,'" & calRed & "','" & calGreen & "','" & calBlue & "')"
+                     VALUES (" & id & "," & decima & ",'" & red & "','" & green & "','" & blue & "','" & white & "',@notas,'" & calRed & "','" & calGreen & "','" & calBlue & "')"
                         cmdPointer.Parameters.Clear()
                         cmdPointer.Parameters.AddWithValue("@notas", If(notas, ""))
 
