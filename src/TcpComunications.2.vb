@@ -25,7 +25,7 @@ Partial Public Class TcpComunications
 
         Dim cmdPointer As SQLiteCommand
         Static db As String
-        Dim enableAlvimex As Boolean = False
+        Dim saveCancelled As Boolean = False
         Dim alvimexResults(,) As Integer
 
         alvimexResults = ComprobarAlvimex(prog)
@@ -42,11 +42,11 @@ Partial Public Class TcpComunications
             If alvimexInfo.DialogResult Then
                 alvimexInfo.Close()
             Else
-                enableAlvimex = True
+                saveCancelled = True
             End If
         End If
 
-        If Not enableAlvimex Then
+        If Not saveCancelled Then
 
 
             ' Each save starts from a copy of the template, so the inserts below fill its tables.
@@ -479,6 +479,6 @@ Partial Public Class TcpComunications
 
         ' False means the save ran, either because no ring problem was found or because the dialog
         ' was accepted.
-        Return enableAlvimex
+        Return saveCancelled
     End Function
 End Class

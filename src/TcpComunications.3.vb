@@ -17,7 +17,7 @@ Partial Public Class TcpComunications
         Dim dl As dlgExport
 
         Dim ArchivoTempConfig As String
-        Dim GuardarConfigOK As Boolean
+        Dim saveCancelled As Boolean
 
         Dim setModeResult As Nullable(Of Boolean)
 
@@ -56,11 +56,11 @@ Partial Public Class TcpComunications
             ' Now write to file
 
             'Modificacio */*/* aquesta linea nomes es per master i slave
-            GuardarConfigOK = GuardarConfig(prog) 'OK
+            saveCancelled = GuardarConfig(prog) 'OK
             'la linea anterior 13-02-2019
 
             '-2-COPY DATABASE 
-            If (GuardarConfigOK = False) Then
+            If (saveCancelled = False) Then
 
                 Dim FileNameAleatorio As String
                 FileNameAleatorio = dl.FileName
