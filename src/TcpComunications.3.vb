@@ -7,11 +7,11 @@ Partial Public Class TcpComunications
 
     Public Function SendProgramByTCP(prog As cProgram) As Object
         ' These Static locals keep their values between calls. mStep is set back to 0 only at the
-        ' end of the transfer branch. aux keeps the last name typed, which pre-fills the dialog on
+        ' end of the transfer branch. exportName keeps the last name typed, which pre-fills the dialog on
         ' the next call.
         Static mStep = 0
         Static processStep = 0
-        Static aux As String = ""
+        Static exportName As String = ""
 
         'DECLARACIONS VARIABLES
         Dim dl As dlgExport
@@ -31,8 +31,8 @@ Partial Public Class TcpComunications
         dl = New dlgExport
 
 
-        If (aux <> "") Then
-            dl.textBox.Text = aux
+        If (exportName <> "") Then
+            dl.textBox.Text = exportName
         End If
 
         dl.comboBox.Visibility = System.Windows.Visibility.Hidden
@@ -64,9 +64,9 @@ Partial Public Class TcpComunications
 
                 Dim FileNameAleatorio As String
                 FileNameAleatorio = dl.FileName
-                aux = dl.textBox.Text
+                exportName = dl.textBox.Text
                 Dim mediaFilename As String
-                mediaFilename = aux
+                mediaFilename = exportName
 
                 'Pasos que hay que hacer para enviar programa
                 '0 guardar programa
@@ -482,7 +482,7 @@ Partial Public Class TcpComunications
                             Dim name As String
                             ' The database is copied under the name typed in the dialog, inside
                             ' the same temp folder. The packets below are still read from temp.db.
-                            name = "C:\PELTARO\temp\" & aux
+                            name = "C:\PELTARO\temp\" & exportName
                             My.Computer.FileSystem.CopyFile("C:\PELTARO\temp\temp.db", name, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
 
 
