@@ -65,8 +65,8 @@ Partial Public Class TcpComunications
                 Dim FileNameAleatorio As String
                 FileNameAleatorio = dl.FileName
                 exportName = dl.textBox.Text
-                Dim mediaFilename As String
-                mediaFilename = exportName
+                Dim dbName As String
+                dbName = exportName
 
                 'Pasos que hay que hacer para enviar programa
                 '0 guardar programa
@@ -487,9 +487,9 @@ Partial Public Class TcpComunications
 
 
                             ThreadSucces = False
-                            ' mediaFilename is the dialog text captured before the loop. This is
+                            ' dbName is the dialog text captured before the loop. This is
                             ' the name the player is given for the database.
-                            RequestSendDataBase(mediaFilename)
+                            RequestSendDataBase(dbName)
 
                             mStep = 13
 
