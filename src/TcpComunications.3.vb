@@ -503,10 +503,10 @@ Partial Public Class TcpComunications
                             End If
 
                         Case 14
-                            Dim Media2fs = New FileStream("C:\PELTARO\temp\temp.db",
+                            Dim dbStream = New FileStream("C:\PELTARO\temp\temp.db",
                                               FileMode.Open, FileAccess.Read)
 
-                            Dim fileLenght As Int64 = Media2fs.Length - 1 'per indicar el final del arxiu
+                            Dim fileLenght As Int64 = dbStream.Length - 1 'per indicar el final del arxiu
 
                             Dim filebytes(59999) As Byte
                             Dim sendBytes As Integer
@@ -516,25 +516,25 @@ Partial Public Class TcpComunications
                             ' Both counters start at 0 so the first database chunk is read, not
                             ' treated as a retry.
                             processStep = 0
-                            While ((fileLenght >= Media2fs.Position) And (mStep <> 20)) 'bucle 
+                            While ((fileLenght >= dbStream.Position) And (mStep <> 20)) 'bucle 
 
 
                                 'Barres de progreso 
                                 Select Case processStep
                                     Case 0
                                         If (auxComptador = 0) Then
-                                            If ((fileLenght - Media2fs.Position) >= 60000) Then
-                                                sendBytes = Media2fs.Read(filebytes, 0, 60000)
+                                            If ((fileLenght - dbStream.Position) >= 60000) Then
+                                                sendBytes = dbStream.Read(filebytes, 0, 60000)
                                             Else
-                                                ReDim filebytes(fileLenght - Media2fs.Position)
-                                                sendBytes = Media2fs.Read(filebytes, 0, filebytes.Length)
+                                                ReDim filebytes(fileLenght - dbStream.Position)
+                                                sendBytes = dbStream.Read(filebytes, 0, filebytes.Length)
                                             End If
 
 
                                             ' The progress label switches to the database text.
                                             ' The value still starts from max_progressBar, where
                                             ' the media transfer left it.
-                                            dlgStatus.ProgressBarValue = max_progressBar + CInt(Media2fs.Position / fileLenght * 1000)
+                                            dlgStatus.ProgressBarValue = max_progressBar + CInt(dbStream.Position / fileLenght * 1000)
                                             dlgStatus.lblGuardando.Content = "Copiando archivos de base de datos.. " & (dlgStatus.ProgressBarValue \ 10).ToString & "%"
                                             dlgStatus.UpdateLayout()
                                             Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, New Action(AddressOf dlgStatus.UpdateProgressBar))
@@ -590,7 +590,7 @@ Partial Public Class TcpComunications
                             End If
 
                             'Close FI
-                            Media2fs.Close()
+                            dbStream.Close()
 
 
 
