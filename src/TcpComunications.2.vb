@@ -96,7 +96,7 @@ Partial Public Class TcpComunications
                         type = "DMX"
                         ' DMX channels are stored 256 lower than their in-memory number, so
                         ' channel 300 is written as 44. HDLR channels keep their number.
-                        chan = CType((prog(i).pwmChannels(j).Channel - 256), String).ToString
+                        chan = (prog(i).pwmChannels(j).Channel - 256).ToString()
                     Else
                         type = "HDLR"
                         chan = prog(i).pwmChannels(j).Channel.ToString()
