@@ -3,9 +3,8 @@ Imports System.Text
 Imports System.Windows
 
 Partial Public Class TcpComunications
-    ' Threading
 
-#Region "Send Color (mixed with settings)"
+#Region "Send Color"
 
     ''' <summary>
     ''' Sends a channel and RGB colour as a 15-byte "*SCNC_RGB" frame, then waits for
@@ -354,7 +353,7 @@ Partial Public Class TcpComunications
 
 #End Region
 
-#Region "Fractioncounter (mixed with playback)"
+#Region "Fractioncounter"
 
     ''' <summary>
     ''' Sends a position in tenths of a second as a 13-byte "*S_TENTH" frame, then waits for
