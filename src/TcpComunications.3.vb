@@ -62,8 +62,6 @@ Partial Public Class TcpComunications
             '-2-COPY DATABASE 
             If (saveCancelled = False) Then
 
-                Dim FileNameAleatorio As String
-                FileNameAleatorio = dl.FileName
                 exportName = dl.textBox.Text
                 Dim dbName As String
                 dbName = exportName
