@@ -370,7 +370,7 @@ Public Class cSequence
         End Set
     End Property
     ''' <summary>
-    ''' Lists the windows, videos, audios, PWM, RGB and output channels in stored order. RGB
+    ''' Lists the windows, videos, audios, PWM, RGB and output channels in stored order. RGBW
     ''' channels and inputs are not listed, and assigning a value has no effect.
     ''' </summary>
     Public Property str As String
